@@ -158,6 +158,19 @@ Partial Public Class wndChumonDialog3
 
     End Sub
     ''' <summary>
+    ''' 確定ボタンクリック・グリッドのダブルクリック
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ckrSelectDialogButton.OnOkClick
+        If (m_blnEnable) Then
+            Call SetGridDataValue()
+            DialogResult = True
+            Me.Close()
+        End If
+    End Sub
+    ''' <summary>
     ''' 戻るボタンクリック
     ''' </summary>
     ''' <param name="sender"></param>

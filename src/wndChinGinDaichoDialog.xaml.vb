@@ -149,6 +149,21 @@ Partial Public Class wndChinGinDaichoDialog
     End Sub
 
     '***************************************************************************************
+    '*　機能　：確定ボタン押下・グリッドのダブルクリック処理
+    '*
+    '*　引数　：sender As Object, e As RoutedEventArgs
+    '*　戻値　：
+    '*　備考　：
+    '***************************************************************************************
+    Private Sub btnEnter_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
+        If m_blnEnable = False Then Return
+
+        Call SetGridDataValue()                 'grid情報を取得
+
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+    '***************************************************************************************
     '*　機能　：キャンセルボタン押下処理（再検索しない場合のみ）
     '*
     '*　引数　：sender As Object ssEventArgs

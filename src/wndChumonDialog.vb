@@ -167,6 +167,24 @@ Partial Public Class wndChumonDialog
         End Try
     End Sub
 
+    ''' <summary>確定ボタン押下・グリッドのダブルクリック</summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub btnEnter_Click _
+         (ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles elrezoSelectDialogButton.OnOkClick
+
+        ' OK処理実行可能の場合のみ
+        If (m_blnEnable = False) Then
+            Exit Sub
+        End If
+
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+
+    End Sub
+
     ''' <summary>キャンセルボタン押下</summary>
     ''' <param name="sender"></param>
     ''' <param name="e"></param>

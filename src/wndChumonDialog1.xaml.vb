@@ -229,6 +229,15 @@ Partial Public Class wndChumonDialog1
     End Sub
 
     ''' <summary>
+    ''' 確定ボタン・グリッドのダブルクリックのイベント
+    ''' </summary>
+    Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        If m_blnEnable = False Then Exit Sub
+        SetGridDataValue()
+        DialogResult = True
+        Me.Close()
+    End Sub
+    ''' <summary>
     ''' キャンセルボタンがクリックされたイベント
     ''' </summary>
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles elrezoSelectDialogButton.OnCancelClick

@@ -199,6 +199,18 @@ Partial Public Class wndChumonDialog2
         End Try
     End Sub
     ''' <summary>
+    ''' 確定ボタン クリック・グリッドのダブルクリック
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles elrezoSelectDialogButton.OnOkClick
+        If m_blnEnable = False Then Exit Sub
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+    ''' <summary>
     ''' キャンセルボタン クリック
     ''' </summary>
     ''' <param name="sender"></param>

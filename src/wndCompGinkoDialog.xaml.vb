@@ -164,6 +164,14 @@ Public Class wndCompGinkoDialog
 
     End Sub
 
+    Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
+        '移動可能データがない場合実行はしない
+        If m_blnEnable = False Then Return
+        'OK処理
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
 
         Me.DialogResult = False

@@ -17,10 +17,8 @@ Imports CKRBASELIBRARY
 ''' <summary>
 ''' wndGinkoDialog.xaml の相互作用ロジック
 ''' </summary>
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class wndGinkoDialog
     Inherits COMWINDOW.ComDialog
-    Implements Global.System.Windows.Markup.IComponentConnector
 
     ''' <summary>
     ''' Set only by SetDataSource. It stays False when the query fails or returns no rows, which
@@ -96,16 +94,6 @@ Partial Public Class wndGinkoDialog
             Me._SyoriMon = Value
         End Set
     End Property
-
-    Friend WithEvents sclViewer As Global.System.Windows.Controls.ScrollViewer
-
-    Friend WithEvents xbtnEnter As Global.System.Windows.Controls.Button
-
-    Friend WithEvents xbtnCancel As Global.System.Windows.Controls.Button
-
-    Friend WithEvents xdgdDialog As Global.Infragistics.Windows.DataPresenter.XamDataGrid
-
-    Private _contentLoaded As Boolean
 
     Public Sub New()
 
@@ -198,6 +186,15 @@ Partial Public Class wndGinkoDialog
         End Try
     End Sub
 
+    Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        ' 取得レコードが無い場合
+        If m_blnEnable = False Then Exit Sub
+        ' 選択された銀行分類情報値をセット
+        SetGridDataValue()
+        ' OKボタンを押した状態
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
         ' キャンセルボタンを押したままの状態
         Me.DialogResult = False
@@ -361,43 +358,4 @@ Partial Public Class wndGinkoDialog
             Call ElrezoMessage.ShowErrorMessage(ex, "")
         End Try
     End Function
-
-    '''<summary>
-    '''InitializeComponent
-    '''</summary>
-    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-     Global.System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0")>  _
-    Public Sub InitializeComponent() Implements Global.System.Windows.Markup.IComponentConnector.InitializeComponent
-        If _contentLoaded Then
-            Return
-        End If
-        _contentLoaded = true
-        Dim resourceLocater As Global.System.Uri = New Global.System.Uri("/OBLEVIK;component/wndginkodialog.xaml", Global.System.UriKind.Relative)
-        Global.System.Windows.Application.LoadComponent(Me, resourceLocater)
-    End Sub
-
-    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-     Global.System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0"),  _
-     Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)>  _
-    Public Sub Connect(ByVal connectionId As Integer, ByVal target As Global.System.Object) Implements Global.System.Windows.Markup.IComponentConnector.Connect
-        ' Generated from the XAML. Ids 1–4 follow the named elements there and change whenever the
-        ' XAML does.
-        If (connectionId = 1) Then
-            Me.sclViewer = CType(target,Global.System.Windows.Controls.ScrollViewer)
-            Return
-        End If
-        If (connectionId = 2) Then
-            Me.xbtnEnter = CType(target,Global.System.Windows.Controls.Button)
-            Return
-        End If
-        If (connectionId = 3) Then
-            Me.xbtnCancel = CType(target,Global.System.Windows.Controls.Button)
-            Return
-        End If
-        If (connectionId = 4) Then
-            Me.xdgdDialog = CType(target,Global.Infragistics.Windows.DataPresenter.XamDataGrid)
-            Return
-        End If
-        Me._contentLoaded = true
-    End Sub
 End Class
