@@ -219,6 +219,20 @@ Public Class wndKintaiDialog
     End Sub
 
     ''' <summary>
+    ''' 確定ボタン押下・グリッドダブルクリック処理
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub btnEnter_Click(sender As Object, e As Windows.RoutedEventArgs) Handles xbtnEnter.Click
+        If m_blnEnable = False Then
+            Return
+        End If
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+    ''' <summary>
     ''' キャンセルボタン押下処理
     ''' </summary>
     ''' <param name="sender"></param>

@@ -135,6 +135,12 @@ Partial Public Class wndKojiDialog
 
     End Sub
 
+    Private Sub btnEnter_Click(sender As Object, e As RoutedEventArgs) Handles xbtnEnter.Click
+        If Not m_blnEnable Then Return
+        SetGridDataValue()
+        DialogResult = True
+        Close()
+    End Sub
     Private Sub btnCancel_Click(sender As Object, e As RoutedEventArgs) Handles xbtnCancel.Click
 
         DialogResult = False

@@ -179,6 +179,21 @@ Partial Public Class wndKojiDialogKansei
     End Sub
     ''' <summary>
     ''' ***********************************************************************
+    ''' * 機能：確定ボタン・グリッドのダブルクリックイベント
+    ''' ***********************************************************************
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        If m_blnEnable = True Then
+            SetGridDataValue()
+            DialogResult = True
+            Me.Close()
+        End If
+    End Sub
+    ''' <summary>
+    ''' ***********************************************************************
     ''' * 機能：キャンセルボタンイベント
     ''' ***********************************************************************
     ''' </summary>

@@ -164,6 +164,20 @@ Partial Public Class wndKojiDialogMisei
     End Sub
 
     ''' <summary>
+    ''' 確定ボタン押下・グリッドのダブルクリック
+    ''' </summary>
+    ''' <param name="sender">イベント発生元オブジェクト</param>
+    ''' <param name="e">イベント発生情報</param>
+    Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
+        If m_blnEnable = False Then
+            Exit Sub
+        End If
+
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+    ''' <summary>
     ''' キャンセルボタン押下
     ''' </summary>
     ''' <param name="sender">イベント発生元オブジェクト</param>

@@ -162,6 +162,13 @@ Partial Public Class wndKojiDialogMiseiKimatsu
             CkrMessage.ShowErrorMessage(ex, "")
         End Try
     End Sub
+    Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        If m_blnEnable Then
+            SetGridDataValue()
+            DialogResult = True
+            Close()
+        End If
+    End Sub
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
         DialogResult = False
         Close()

@@ -2,10 +2,8 @@ Imports CKRBASELIBRARY
 Imports CKRBASELIBRARY.ElrezoMessage
 Imports COMLIBRARY
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class wndKojiDialogR
     Inherits COMWINDOW.ComDialog
-    Implements System.Windows.Markup.IComponentConnector
 
 #Region " 変数定義 "
     Private m_blnEnable As Boolean
@@ -144,6 +142,22 @@ Partial Public Class wndKojiDialogR
         End Try
     End Sub
 
+    ''' <summary>
+    ''' 確定ボタン押下時・グリッドダブルクリック時の動作
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub btnEnter_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
+        If (m_blnEnable = False) Then
+            Exit Sub
+        End If
+
+        Call SetGridDataValue()
+
+        Me.DialogResult = True
+        Close()
+    End Sub
     ''' <summary>
     ''' ｷｬﾝｾﾙボタン押下時の動作
     ''' </summary>
@@ -401,89 +415,5 @@ Partial Public Class wndKojiDialogR
 
         Return strValue
     End Function
-#End Region
-
-
-#Region " InitializeComponent において生成されたコード "
-
-    '''<summary>
-    '''sclViewer コントロール。
-    '''</summary>
-    '''<remarks>
-    '''自動生成されたフィールド。
-    '''変更するには、フィールドの宣言をデザイナー ファイルから code-behind ファイルに移動します。
-    '''</remarks>
-    Friend WithEvents sclViewer As Global.System.Windows.Controls.ScrollViewer
-
-    '''<summary>
-    '''xbtnEnter コントロール。
-    '''</summary>
-    '''<remarks>
-    '''自動生成されたフィールド。
-    '''変更するには、フィールドの宣言をデザイナー ファイルから code-behind ファイルに移動します。
-    '''</remarks>
-    Friend WithEvents xbtnEnter As Global.System.Windows.Controls.Button
-
-    '''<summary>
-    '''xbtnCancel コントロール。
-    '''</summary>
-    '''<remarks>
-    '''自動生成されたフィールド。
-    '''変更するには、フィールドの宣言をデザイナー ファイルから code-behind ファイルに移動します。
-    '''</remarks>
-    Friend WithEvents xbtnCancel As Global.System.Windows.Controls.Button
-
-    '''<summary>
-    '''xdgdDialog コントロール。
-    '''</summary>
-    '''<remarks>
-    '''自動生成されたフィールド。
-    '''変更するには、フィールドの宣言をデザイナー ファイルから code-behind ファイルに移動します。
-    '''</remarks>
-    Friend WithEvents xdgdDialog As Global.Infragistics.Windows.DataPresenter.XamDataGrid
-
-
-    Private _contentLoaded As Boolean
-
-    ''' <summary>
-    ''' InitializeComponent
-    ''' </summary>
-    <System.Diagnostics.DebuggerNonUserCodeAttribute(), _
-     System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0")> _
-    Public Sub InitializeComponent() Implements System.Windows.Markup.IComponentConnector.InitializeComponent
-        If _contentLoaded Then
-            Return
-        End If
-        _contentLoaded = True
-        Dim resourceLocater As System.Uri = New System.Uri("/OBLEVIK;component/wndkojidialogr.xaml", System.UriKind.Relative)
-        System.Windows.Application.LoadComponent(Me, resourceLocater)
-    End Sub
-
-    ''' <summary>
-    ''' Connect
-    ''' </summary>
-    <System.Diagnostics.DebuggerNonUserCodeAttribute(), _
-     System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0"), _
-     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)> _
-    Public Sub Connect(ByVal connectionId As Integer, ByVal target As Object) Implements System.Windows.Markup.IComponentConnector.Connect
-        If (connectionId = 1) Then
-            Me.sclViewer = CType(target, System.Windows.Controls.ScrollViewer)
-            Return
-        End If
-        If (connectionId = 2) Then
-            Me.xbtnEnter = CType(target, System.Windows.Controls.Button)
-            Return
-        End If
-        If (connectionId = 3) Then
-            Me.xbtnCancel = CType(target, System.Windows.Controls.Button)
-            Return
-        End If
-        If (connectionId = 4) Then
-            Me.xdgdDialog = CType(target, Infragistics.Windows.DataPresenter.XamDataGrid)
-            Return
-        End If
-        Me._contentLoaded = True
-    End Sub
-
 #End Region
 End Class

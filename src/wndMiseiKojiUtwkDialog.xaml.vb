@@ -153,6 +153,17 @@ Partial Public Class wndMiseiKojiUtwkDialog
     End Sub
 
     ''' <summary>
+    ''' The 確定 button and a grid double-click confirm the active row, as Enter does.
+    ''' </summary>
+    Private Sub btnEnter_Click(sender As Object, e As RoutedEventArgs) Handles xbtnEnter.Click
+        If m_blnEnable = False Then
+            Exit Sub
+        End If
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+    ''' <summary>
     ''' Cancel leaves every returned property at the value it had before the dialog opened.
     ''' </summary>
     Private Sub btnCancel_Click(sender As Object, e As RoutedEventArgs) Handles xbtnCancel.Click

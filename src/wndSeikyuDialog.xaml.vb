@@ -220,6 +220,19 @@ Public Class wndSeikyuDialog
     End Sub
 
     ''' <summary>
+    ''' 確定ボタンクリック・グリッドのダブルクリック
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub btnEnter_Click(sender As Object, e As RoutedEventArgs) Handles ckrSelectDialogButton.OnOkClick
+        If Me.m_blnEnable Then
+            Call Me.SetGridDataValue()
+            DialogResult = True
+            Me.Close()
+        End If
+    End Sub
+    ''' <summary>
     ''' 閉じるボタンクリック
     ''' </summary>
     ''' <param name="sender"></param>
