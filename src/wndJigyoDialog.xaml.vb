@@ -138,6 +138,13 @@ Partial Public Class wndJigyoDialog
             ElrezoMessage.ShowErrorMessage(ex, "")    'ｴﾗｰﾒｯｾｰｼﾞ
         End Try
     End Sub
+    Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        If m_blnEnable = True Then
+            Call SetGridDataValue()
+            MyBase.DialogResult = True
+            MyBase.Close()
+        End If
+    End Sub
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
         MyBase.DialogResult = False
         MyBase.Close()

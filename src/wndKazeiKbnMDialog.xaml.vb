@@ -150,6 +150,25 @@ Partial Public Class wndKazeiKbnMDialog
 
     ''' -----------------------------------------------------------------------------
     ''' <summary>
+    '''  確定ボタンクリック・グリッドのダブルクリック
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    ''' <history>
+    ''' </history>
+    ''' -----------------------------------------------------------------------------
+    Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        If m_blnEnable = False Then
+            Return
+        End If
+        Call SetGridDataValue()
+        DialogResult = True
+        Call Me.Close()
+    End Sub
+
+    ''' -----------------------------------------------------------------------------
+    ''' <summary>
     '''  キャンセルボタンクリック
     ''' </summary>
     ''' <param name="sender"></param>
@@ -238,7 +257,7 @@ Partial Public Class wndKazeiKbnMDialog
                 ' Both bounds are inclusive, so lSt 10 and lEd 20 give "コード BETWEEN 10 AND 20". An
                 ' lSt above lEd returns no rows.
                 strSql += " WHERE  コード BETWEEN " & _lSt.ToString & " AND " & _lEd.ToString & " "
-                strSql += " ORDER BY 科目コード"
+                strSql += " ORDER BY コード"
             End If
 
             ' データソースのセット

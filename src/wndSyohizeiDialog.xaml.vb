@@ -699,8 +699,10 @@ Public Class wndSyohizeiDialog
                 Exit Sub
             End If
 
-            ' A business type the user cannot edit is stored as "0".
-            If Not xcmbJigyoKbn.IsEditable Then
+            ' The chosen business type is stored; one the user cannot choose is stored as "0".
+            If xcmbJigyoKbn.IsEnabled Then
+                m_pstGetShozei.cJigyoKbn = CnvCStr(xcmbJigyoKbn.SelectedValue, "0")
+            Else
                 m_pstGetShozei.cJigyoKbn = "0"
             End If
 
@@ -1357,7 +1359,8 @@ Public Class wndSyohizeiDialog
 
             If m_pstGetShozei.cTrKbn.Equals(CStr(2)) And m_sKazeiKbn >= 10 And m_sKazeiKbn <= 19 And m_stKF30.cSinkoku.Equals(CStr(2)) Then
                 ' The business type can be chosen only for sales codes 10 to 19 when KF30's
-                ' cSinkoku is "2".
+                ' cSinkoku is "2". The list emptied while no code was entered is filled again.
+                InitJigyoCmb()
                 xcmbJigyoKbn.IsEnabled = True
             End If
 
@@ -1790,7 +1793,7 @@ Public Class wndSyohizeiDialog
         End If
 
 
-        lInt = lLong / CLng(10 ^ iDec)
+        lInt = lLong \ CLng(10 ^ iDec)
         lFraction = lLong Mod CLng(10 ^ iDec)
 
         If bolSign Then
