@@ -215,6 +215,23 @@ Partial Public Class wndKamokuDialog
     End Sub
 
     '-------------------------------------------------------------------------------
+    '   機能:確定ボタンクリック・グリッドのダブルクリック
+    '   引数:sender - イベント発生元 
+    '        e - イベントデフォルトパラメータｰ
+    ' 戻り値:なし
+    '-------------------------------------------------------------------------------
+    Private Sub btnEnter_Click( _
+        ByVal sender As System.Object, _
+        ByVal e As System.Windows.RoutedEventArgs)
+        If m_blnEnable = False Then
+            Return
+        End If
+        Call SetGridDataValue()     'Grid選択時のデータを変数にセット
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+
+    '-------------------------------------------------------------------------------
     '   機能:閉じるボタンクリック
     '   引数:sender - イベント発生元 
     '        e - イベントデフォルトパラメータｰ
@@ -404,7 +421,8 @@ Partial Public Class wndKamokuDialog
                 strSql &= ", 略名称"
                 strSql &= ", 工事入力区分"
                 strSql &= " FROM KF10"
-                strSql &= strNoSql
+                ' The exclusion starts with AND, so this branch gives it a WHERE of its own.
+                strSql &= " WHERE 1 = 1" & strNoSql
                 strSql &= " ORDER BY 科目コード"
 
                 ' FieldLayouts(1) is the second layout declared in the XAML, the IsDefault one.

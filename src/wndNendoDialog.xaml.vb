@@ -103,6 +103,13 @@ Partial Public Class wndNendoDialog
         End Try
     End Sub
 
+    Private Sub btnEnter_Click(sender As Object, e As RoutedEventArgs) Handles xbtnEnter.Click
+        If Not m_blnEnable Then Exit Sub
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+
     Private Sub btnCancel_Click(sender As Object, e As RoutedEventArgs) Handles xbtnCancel.Click
         '内容：「ｷｬﾝｾﾙ」ﾎﾞﾀﾝ押下時の処理
         Me.DialogResult = False

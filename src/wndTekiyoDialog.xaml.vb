@@ -183,6 +183,15 @@ Partial Public Class wndTekiyoDialog
 
     End Sub
 
+    Private Sub btnEnter_Click(sender As Object, e As RoutedEventArgs) Handles xbtnEnter.Click
+        If Not m_blnEnable Then
+            Exit Sub
+        End If
+        Me.SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+
     Private Sub btnCancel_Click(sender As Object, e As RoutedEventArgs) Handles xbtnCancel.Click
         'キャンセル
         Me.DialogResult = False

@@ -185,6 +185,15 @@ Partial Public Class wndKamokuNDialog
             ElrezoMessage.ShowErrorMessage(ex, "")
         End Try
     End Sub
+    Private Sub btnEnter_Click(ByVal sender As System.Object, _
+                               ByVal e As System.Windows.RoutedEventArgs)
+        If Not m_blnEnable Then
+            Return
+        End If
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
     Private Sub btnCancel_Click(ByVal sender As System.Object, _
                                 ByVal e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
         Me.DialogResult = False
@@ -259,7 +268,8 @@ Partial Public Class wndKamokuNDialog
                 strKmkNmF += ", 略名称"
                 strKmkNmF += ", 工事入力区分"
                 strKmkNmF += " FROM KF10"
-                strKmkNmF += sql
+                ' The exclusion starts with AND, so this branch gives it a WHERE of its own.
+                strKmkNmF += " WHERE 1 = 1" & sql
                 strKmkNmF += " ORDER BY 科目コード"
             Else
                 strKmkNmF = "SELECT "

@@ -167,6 +167,15 @@ Partial Public Class wndKyuyoKomokuDialog
         End Try
     End Sub
     ''' <summary>
+    ''' 確定ボタンクリック・グリッドのダブルクリック処理
+    ''' </summary>
+    Private Sub btnEnter_Click(sender As Object, e As System.Windows.RoutedEventArgs)
+        If Not Me.m_blnEnable Then Exit Sub
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+    ''' <summary>
     ''' キャンセルボタンクリック処理
     ''' </summary>
     Private Sub btnCancel_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
