@@ -130,6 +130,15 @@ Partial Public Class wndDataKbnDialog
         End Try
     End Sub
 
+    Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        If m_blnEnable = False Then
+            Exit Sub
+        End If
+        Call SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
         Me.DialogResult = False
 

@@ -198,6 +198,16 @@ Public Class wndShoZokBuDialog
     End Sub
 #End Region '_PreviewKeyDown(キー押下時の動作)
 
+#Region "btnEnter_Click確定ボタン"
+    Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
+        If m_blnEnable Then
+            SetGridDataValue()
+            Me.DialogResult = True
+            Me.Close()
+        End If
+    End Sub
+#End Region
+
 #Region "btnCancel_Clickキャンセルボタン"
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
         Me.DialogResult = False

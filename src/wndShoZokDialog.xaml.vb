@@ -160,6 +160,13 @@ Public Class wndShoZokDialog
 
     End Sub
 
+    Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
+        If m_blnEnable = False Then Return
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
 
         Me.DialogResult = False

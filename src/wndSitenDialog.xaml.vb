@@ -152,6 +152,13 @@ Partial Public Class wndSitenDialog
         End Try
     End Sub
 
+    Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        If Me.m_blnEnable = False Then : Exit Sub : End If
+        Call SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles xbtnCancel.Click
         Me.DialogResult = False
         Me.Close()

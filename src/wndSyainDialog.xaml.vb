@@ -297,6 +297,27 @@ Partial Public Class wndSyainDialog : Inherits ComDialog
 #Region "ボタンイベント"
 
     '<summary>
+    '確定ボタンクリック・グリッドのダブルクリック
+    '</summary>
+    '<param name="sender"></param>
+    '<param name="e"></param>
+    Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
+        ' 処理をスキップ
+        If Me.m_blnEnable = False Then
+            Exit Sub
+        End If
+
+        ' データを格納
+        SetGridDataValue()
+
+        ' ダイアログの結果を返す
+        Me.DialogResult = True
+
+        ' ダイアログを閉じる
+        Me.Close()
+    End Sub
+
+    '<summary>
     'キャンセルボタンクリック
     '</summary>
     '<param name="sender"></param>

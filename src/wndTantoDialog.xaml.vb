@@ -128,6 +128,18 @@ Partial Public Class wndTantoDialog
     End Sub
 
     ''' <summary>
+    ''' 決定ボタンクリック・グリッドのダブルクリック イベント
+    ''' </summary>
+    Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        If m_blnEnable = False Then
+            Exit Sub
+        End If
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+
+    ''' <summary>
     ''' キャンセルボタンクリック イベント
     ''' </summary>
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
