@@ -155,6 +155,13 @@ Partial Public Class wndGyosyaDialog
         End Try
     End Sub
 
+    Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
+        If Not m_blnEnable Then Exit Sub
+        SetGridDataValue()
+        DialogResult = True
+        Me.Close()
+    End Sub
+
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
         DialogResult = False
         Me.Close()

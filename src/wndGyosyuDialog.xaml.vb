@@ -127,6 +127,18 @@ Partial Public Class wndGyosyuDialog
 
     End Sub
     ''' <summary>
+    ''' [Click]確定クリック・グリッドのダブルクリック時処理
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        If Not m_blnEnable Then Exit Sub
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+    ''' <summary>
     ''' [Click]キャンセルクリック時処理
     ''' </summary>
     ''' <param name="sender"></param>

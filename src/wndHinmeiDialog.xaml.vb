@@ -196,12 +196,12 @@ Partial Public Class wndHinmeiDialog
                 Me.rbSyuyou.Visibility = Windows.Visibility.Collapsed
                 Me.rbZen.Visibility = Windows.Visibility.Collapsed
                 m_Kbn = 0 '表示する品名区分をセット。0:外注、1:労務外注、2:重機リース。現状、外注を使用。
+                ' Loads the debit account codes that SetDataSource uses for the Type 7 filter. It
+                ' must run before SetDataSource, which checking rbGai runs.
+                getYoteiGenkaCtrl()
                 rbGai.IsChecked = True
                 rbRouGai.IsChecked = False
                 rbJuki.IsChecked = False
-                ' Loads the debit account codes that SetDataSource uses for the Type 7 filter. It
-                ' must run before SetDataSource.
-                getYoteiGenkaCtrl()
             Else
                 Me.rbGai.Visibility = Windows.Visibility.Collapsed
                 Me.rbRouGai.Visibility = Windows.Visibility.Collapsed
@@ -306,6 +306,12 @@ Partial Public Class wndHinmeiDialog
             Me.xtxtHankakuText.Text = Me.xtxtHankakuText.Text.Substring(0, 5)
         End If
         applyFilter()
+    End Sub
+    Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        If m_blnEnable = False Then Exit Sub
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
     End Sub
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
         Me.DialogResult = False

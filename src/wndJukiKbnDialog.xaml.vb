@@ -136,6 +136,25 @@ Partial Public Class wndJukiKbnDialog
 
     ''' -----------------------------------------------------------------------------
     ''' <summary>
+    '''  確定ボタンクリック・グリッドのダブルクリック
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    ''' <history>
+    ''' </history>
+    ''' -----------------------------------------------------------------------------
+    Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        If m_blnEnable = False Then
+            Return
+        End If
+        Call SetGridDataValue()
+        DialogResult = True
+        Call Me.Close()
+    End Sub
+
+    ''' -----------------------------------------------------------------------------
+    ''' <summary>
     '''  キャンセルボタンクリック
     ''' </summary>
     ''' <param name="sender"></param>

@@ -107,6 +107,13 @@ Partial Public Class wndKosyuDialog
         End Try
     End Sub
 
+    Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
+        If Not m_blnEnable Then Exit Sub
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
         Me.DialogResult = False
         Me.Close()

@@ -17,10 +17,8 @@ Imports CKRBASELIBRARY
 ''' <summary>
 ''' wndKosyuMeiDialog.xaml の相互作用ロジック
 ''' </summary>
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class wndKosyuMeiDialog
     Inherits COMWINDOW.ComDialog
-    Implements Global.System.Windows.Markup.IComponentConnector
 
     ''' <summary>
     ''' Set only by SetDataSource. It stays False when the query fails or returns no rows, which
@@ -78,16 +76,6 @@ Partial Public Class wndKosyuMeiDialog
             Me._Type = value
         End Set
     End Property
-
-    Friend WithEvents sclViewer As Global.System.Windows.Controls.ScrollViewer
-
-    Friend WithEvents xbtnEnter As Global.System.Windows.Controls.Button
-
-    Friend WithEvents xbtnCancel As Global.System.Windows.Controls.Button
-
-    Friend WithEvents xdgdDialog As Global.Infragistics.Windows.DataPresenter.XamDataGrid
-
-    Private _contentLoaded As Boolean
 
     Public Sub New()
         ' この呼び出しは、デザイナで必要になります。
@@ -177,6 +165,14 @@ Partial Public Class wndKosyuMeiDialog
         Catch ex As Exception
             Call ElrezoMessage.ShowErrorMessage(ex, "")
         End Try
+    End Sub
+
+    Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        If m_blnEnable = False Then Exit Sub
+        SetGridDataValue()
+        ' OKボタンを押した状態にする。
+        Me.DialogResult = True
+        Me.Close()
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnCancel.Click
@@ -355,43 +351,4 @@ Partial Public Class wndKosyuMeiDialog
             Call ElrezoMessage.ShowErrorMessage(ex, "")
         End Try
     End Function
-
-    '''<summary>
-    '''InitializeComponent
-    '''</summary>
-    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-     Global.System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0")>  _
-    Public Sub InitializeComponent() Implements Global.System.Windows.Markup.IComponentConnector.InitializeComponent
-        If _contentLoaded Then
-            Return
-        End If
-        _contentLoaded = true
-        Dim resourceLocater As Global.System.Uri = New Global.System.Uri("/OBLEVIK;component/wndkosyumeidialog.xaml", Global.System.UriKind.Relative)
-        Global.System.Windows.Application.LoadComponent(Me, resourceLocater)
-    End Sub
-
-    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-     Global.System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0"),  _
-     Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)>  _
-    Public Sub Connect(ByVal connectionId As Integer, ByVal target As Global.System.Object) Implements Global.System.Windows.Markup.IComponentConnector.Connect
-        ' Generated from the XAML. Ids 1–4 follow the named elements there and change whenever the
-        ' XAML does.
-        If (connectionId = 1) Then
-            Me.sclViewer = CType(target,Global.System.Windows.Controls.ScrollViewer)
-            Return
-        End If
-        If (connectionId = 2) Then
-            Me.xbtnEnter = CType(target,Global.System.Windows.Controls.Button)
-            Return
-        End If
-        If (connectionId = 3) Then
-            Me.xbtnCancel = CType(target,Global.System.Windows.Controls.Button)
-            Return
-        End If
-        If (connectionId = 4) Then
-            Me.xdgdDialog = CType(target,Global.Infragistics.Windows.DataPresenter.XamDataGrid)
-            Return
-        End If
-        Me._contentLoaded = true
-    End Sub
 End Class

@@ -122,6 +122,21 @@ Partial Public Class wndUnitDialog
     End Sub
 
     ''' <summary>
+    ''' 確定ボタン押下時・グリッドのダブルクリック時
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub btnEnter_Click(sender As Object, e As Windows.RoutedEventArgs)
+        If (m_blnEnable = False) Then
+            Exit Sub
+        End If
+        Call SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+
+    ''' <summary>
     ''' キャンセルボタン押下時
     ''' </summary>
     ''' <param name="sender"></param>

@@ -129,6 +129,18 @@ Partial Public Class wndJukiDialog
     End Sub
 
     ''' <summary>
+    ''' 確定ボタンクリック・グリッドのダブルクリック時に実行する処理
+    ''' </summary>
+    ''' <param name="sender">オブジェクト</param>
+    ''' <param name="e">引数データ</param>
+    Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        If Not m_blnEnable Then Return
+        SetGridDataValue()
+        Me.DialogResult = True
+        Me.Close()
+    End Sub
+
+    ''' <summary>
     ''' キャンセルボタンクリック時に実行する処理
     ''' </summary>
     ''' <param name="sender">オブジェクト</param>
