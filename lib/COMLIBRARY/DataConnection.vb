@@ -69,18 +69,13 @@ Public Class DataConnection
     End Sub
 
     ''' <summary>
-    ''' Writes the table's new, changed and deleted rows to the table that the query reads, within the
-    ''' open transaction.
+    ''' Inserts the table's new rows into the table that the query reads, within the open transaction.
     ''' </summary>
     Public Sub UpdateDataTable(ByVal sql As String, ByVal table As DataTable)
         Dim adapter As SqlDataAdapter = NewAdapter(sql)
         Using builder As New SqlCommandBuilder(adapter)
             adapter.InsertCommand = builder.GetInsertCommand()
-            adapter.UpdateCommand = builder.GetUpdateCommand()
-            adapter.DeleteCommand = builder.GetDeleteCommand()
-            For Each cmd As SqlCommand In {adapter.InsertCommand, adapter.UpdateCommand, adapter.DeleteCommand}
-                cmd.Transaction = m_Transaction
-            Next
+            adapter.InsertCommand.Transaction = m_Transaction
             adapter.Update(table)
         End Using
     End Sub

@@ -75,9 +75,9 @@ Namespace Infragistics.Controls.Grids
         Private Sub SelectedRows_CollectionChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
             If m_Syncing Then Return
             m_Syncing = True
-            SelectedItems.Clear()
+            UnselectAll()
             For Each row As Row In SelectionSettings.SelectedRows
-                SelectedItems.Add(row.Data)
+                If SelectionMode = DataGridSelectionMode.Single Then SelectedItem = row.Data Else SelectedItems.Add(row.Data)
             Next
             m_Syncing = False
             RaiseEvent SelectedRowsCollectionChanged(Me, New SelectionCollectionChangedEventArgs(Of SelectedRowsCollection)(SelectionSettings.SelectedRows))
@@ -115,7 +115,7 @@ Namespace Infragistics.Controls.Grids
                 Return m_Grid.SelectionSettings.SelectedRows.Contains(Me)
             End Get
             Set(value As Boolean)
-                If value AndAlso Not IsSelected Then m_Grid.SelectionSettings.SelectedRows.Add(Me)
+                If value Then m_Grid.SelectionSettings.SelectedRows.Add(Me)
                 If Not value Then m_Grid.SelectionSettings.SelectedRows.Remove(Me)
             End Set
         End Property
@@ -191,8 +191,13 @@ Namespace Infragistics.Controls.Grids
         Public ReadOnly Property SelectedRows As New SelectedRowsCollection
     End Class
 
+    ''' <summary>The selected rows, each once.</summary>
     Public Class SelectedRowsCollection
         Inherits ObservableCollection(Of Row)
+
+        Protected Overrides Sub InsertItem(ByVal index As Integer, ByVal item As Row)
+            If Not Contains(item) Then MyBase.InsertItem(index, item)
+        End Sub
     End Class
 
     Public Class SelectionCollectionChangedEventArgs(Of T)
