@@ -1360,8 +1360,10 @@ Public Class wndSyohizeiDialog
             If m_pstGetShozei.cTrKbn.Equals(CStr(2)) And m_sKazeiKbn >= 10 And m_sKazeiKbn <= 19 And m_stKF30.cSinkoku.Equals(CStr(2)) Then
                 ' The business type can be chosen only for sales codes 10 to 19 when KF30's
                 ' cSinkoku is "2". The list emptied while no code was entered is filled again.
-                InitJigyoCmb()
+                If xcmbJigyoKbn.ItemsSource Is Nothing Then InitJigyoCmb()
                 xcmbJigyoKbn.IsEnabled = True
+            Else
+                xcmbJigyoKbn.IsEnabled = False
             End If
 
         Else
