@@ -139,6 +139,8 @@ Namespace Infragistics.Windows.DataPresenter
             Dim filters As RecordFilterCollection = DefaultLayout().RecordFilters
             m_Viewable = m_Records.Where(Function(r) filters.All(Function(f) f.Matches(r))).ToList()
             ItemsSource = m_Viewable.Select(Function(r) r.DataItem).ToList()
+            ' A hidden active record gives way to the first one shown, or to none.
+            If m_ActiveRecord IsNot Nothing AndAlso Not m_Viewable.Contains(m_ActiveRecord) Then ActiveRecord = m_Viewable.FirstOrDefault()
         End Sub
 
         Private Sub FieldLayouts_CollectionChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
