@@ -136,10 +136,12 @@ Partial Public Class wndChumonDialog3
         Try
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on a focused button of the bar is left to that button.
+                    If ckrSelectDialogButton.IsKeyboardFocusWithin Then Exit Select
                     ' Enter is marked handled even when the list is empty, so the grid never
                     ' receives it.
                     e.Handled = True
-                    If (m_blnEnable) Then
+                    If (m_blnEnable) AndAlso GetActiveRecord() IsNot Nothing Then
                         ' The keys are read from the active record before DialogResult is set, so
                         ' the caller sees the chosen order once ShowDialog returns.
                         Call SetGridDataValue()
@@ -164,7 +166,7 @@ Partial Public Class wndChumonDialog3
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ckrSelectDialogButton.OnOkClick
-        If (m_blnEnable) Then
+        If (m_blnEnable) AndAlso GetActiveRecord() IsNot Nothing Then
             Call SetGridDataValue()
             DialogResult = True
             Me.Close()

@@ -124,12 +124,14 @@ Partial Public Class wndChinGinDaichoDialog
             Select Case e.Key
                 Case Key.Enter _
                     , Key.Return
-                    ' This is handled in the preview phase, so neither the grid nor a focused
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
+                    ' This is handled in the preview phase, so neither the grid nor the OK
                     ' button receives Enter before the values are read.
                     e.Handled = True                        'イベントの伝播を中味
                     ' With no rows, Enter is swallowed and the dialog stays open. Only Escape or
                     ' Cancel can close it.
-                    If m_blnEnable = False Then Return
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then Return
 
                     Call SetGridDataValue()                 'grid情報を取得
 
@@ -156,7 +158,7 @@ Partial Public Class wndChinGinDaichoDialog
     '*　備考　：
     '***************************************************************************************
     Private Sub btnEnter_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
-        If m_blnEnable = False Then Return
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then Return
 
         Call SetGridDataValue()                 'grid情報を取得
 

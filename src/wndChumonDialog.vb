@@ -41,8 +41,7 @@ Partial Public Class wndChumonDialog
     Public Property IsChumonNo As Integer
         Get
             ' Until a value is set, the backing field is Nothing, and CInt turns that into 0.
-            ' After a confirm with no active record it holds "", and CInt("") throws
-            ' InvalidCastException.
+            ' A confirm needs an active record, so the field never holds "".
             Return CInt(Me._IsChumonNo)
         End Get
         Set(value As Integer)
@@ -134,12 +133,14 @@ Partial Public Class wndChumonDialog
             ' キー押下
             Select Case e.Key
                 Case Key.Enter, Key.Return
+                    ' Enter on a focused button of the bar is left to that button.
+                    If elrezoSelectDialogButton.IsKeyboardFocusWithin Then Exit Select
                     ' Handled before the m_blnEnable check, so Enter is swallowed even with an
                     ' empty list.
                     e.Handled = True
 
                     ' OK処理実行可能の場合のみ
-                    If (m_blnEnable = False) Then
+                    If (m_blnEnable = False) OrElse GetActiveRecord() Is Nothing Then
                         Exit Sub
                     End If
 
@@ -175,7 +176,7 @@ Partial Public Class wndChumonDialog
          (ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles elrezoSelectDialogButton.OnOkClick
 
         ' OK処理実行可能の場合のみ
-        If (m_blnEnable = False) Then
+        If (m_blnEnable = False) OrElse GetActiveRecord() Is Nothing Then
             Exit Sub
         End If
 

@@ -155,11 +155,13 @@ Partial Public Class wndChumonDialog1
         Try
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on a focused button of the bar is left to that button.
+                    If elrezoSelectDialogButton.IsKeyboardFocusWithin Then Exit Select
                     ' The key is marked handled even when there are no rows, so Enter never
                     ' reaches the grid.
                     e.Handled = True
 
-                    If m_blnEnable = False Then Exit Sub
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then Exit Sub
 
                     ' The values are read from the active record before closing, so the caller
                     ' sees the row the user picked.
@@ -232,7 +234,7 @@ Partial Public Class wndChumonDialog1
     ''' 確定ボタン・グリッドのダブルクリックのイベント
     ''' </summary>
     Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        If m_blnEnable = False Then Exit Sub
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then Exit Sub
         SetGridDataValue()
         DialogResult = True
         Me.Close()

@@ -119,10 +119,12 @@ Partial Public Class wndChumonDialog2
         Try
             Select Case e.Key
                 Case System.Windows.Input.Key.Enter, System.Windows.Input.Key.Return
+                    ' Enter on a focused button of the bar is left to that button.
+                    If elrezoSelectDialogButton.IsKeyboardFocusWithin Then Exit Select
                     e.Handled = True
                     ' Handled is set before the check, so Enter on an empty list neither closes
                     ' the dialog nor reaches the grid.
-                    If m_blnEnable = False Then Exit Sub
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then Exit Sub
                     SetGridDataValue()
                     Me.DialogResult = True
                     Me.Close()
@@ -205,7 +207,7 @@ Partial Public Class wndChumonDialog2
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles elrezoSelectDialogButton.OnOkClick
-        If m_blnEnable = False Then Exit Sub
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then Exit Sub
         SetGridDataValue()
         Me.DialogResult = True
         Me.Close()

@@ -140,10 +140,12 @@ Public Class wndCompGinkoDialog
                 ' Enter is handled at preview level so the grid does not act on it, and it is
                 ' marked handled even when there are no rows.
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     'EnterKeyの場合OK処理
                     e.Handled = True
                     '移動可能データがない場合実行はしない
-                    If m_blnEnable = False Then Return
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then Return
                     'OK処理
                     SetGridDataValue()
                     ' The result is set only after pCd and pNm are copied from the active record.
@@ -166,7 +168,7 @@ Public Class wndCompGinkoDialog
 
     Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
         '移動可能データがない場合実行はしない
-        If m_blnEnable = False Then Return
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then Return
         'OK処理
         SetGridDataValue()
         Me.DialogResult = True

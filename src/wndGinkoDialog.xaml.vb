@@ -158,9 +158,11 @@ Partial Public Class wndGinkoDialog
             ' instead of being handled inside the grid.
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     e.Handled = True        ' キーイベントは左に渡さない。
                     ' 取得レコードが無い場合
-                    If m_blnEnable = False Then
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
 
                         ' Enter with no rows neither closes the dialog nor reaches the grid.
                         Exit Sub
@@ -188,7 +190,7 @@ Partial Public Class wndGinkoDialog
 
     Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         ' 取得レコードが無い場合
-        If m_blnEnable = False Then Exit Sub
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then Exit Sub
         ' 選択された銀行分類情報値をセット
         SetGridDataValue()
         ' OKボタンを押した状態

@@ -137,10 +137,12 @@ Partial Public Class wndGyosyaDialog
         Try
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     e.Handled = True
                     ' Handled is set first so Enter never reaches the grid, even when the list
                     ' is empty and nothing is returned.
-                    If Not m_blnEnable Then Exit Sub
+                    If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Exit Sub
                     SetGridDataValue()
                     DialogResult = True
                     Me.Close()
@@ -156,7 +158,7 @@ Partial Public Class wndGyosyaDialog
     End Sub
 
     Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
-        If Not m_blnEnable Then Exit Sub
+        If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Exit Sub
         SetGridDataValue()
         DialogResult = True
         Me.Close()

@@ -84,11 +84,13 @@ Partial Public Class wndHaccyusyaDialog
             Select Case e.Key
                             '一覧キー操作
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     '「OK」使用可能の場合＝Trueの場合のみ返却値を設定してダイアログを閉じる
                     e.Handled = True
                     ' Handled is already True here, so with an empty list Enter does nothing
-                    ' instead of reaching the grid or a button.
-                    If Not m_blnEnable Then Exit Sub
+                    ' instead of reaching the grid or the OK button.
+                    If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Exit Sub
                     ' The values come from the active record, so whichever row has the cursor is
                     ' returned.
                     SetGridDataValue()
@@ -113,7 +115,7 @@ Partial Public Class wndHaccyusyaDialog
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        If Not m_blnEnable Then Exit Sub
+        If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Exit Sub
         SetGridDataValue()
         Me.DialogResult = True
         Me.Close()

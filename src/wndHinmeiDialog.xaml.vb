@@ -248,13 +248,14 @@ Partial Public Class wndHinmeiDialog
         Try
             Select Case e.Key
                 Case System.Windows.Input.Key.Enter, System.Windows.Input.Key.Return ' エンター
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' Handling Enter in Preview at window level stops the grid from using it. When
                     ' no rows were loaded, Enter is swallowed and does nothing.
                     e.Handled = True '他のキーダウンイベントに渡さない
-                    If m_blnEnable = False Then Exit Sub
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then Exit Sub
 
-                    ' With no active record every returned value falls back to an empty string or
-                    ' 0.
+                    ' Reached only with an active record, so the values are that record's.
                     SetGridDataValue()
 
                     Me.DialogResult = True
@@ -308,7 +309,7 @@ Partial Public Class wndHinmeiDialog
         applyFilter()
     End Sub
     Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        If m_blnEnable = False Then Exit Sub
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then Exit Sub
         SetGridDataValue()
         Me.DialogResult = True
         Me.Close()

@@ -114,11 +114,13 @@ Partial Public Class wndJigyoDialog
 
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' Enter is marked handled even when the list is empty, so it never reaches the
                     ' grid.
                     e.Handled = True
 
-                    If m_blnEnable = True Then
+                    If m_blnEnable = True AndAlso GetActiveRecord() IsNot Nothing Then
                         '決定処理
                         '   選択結果格納
                         Call SetGridDataValue()
@@ -139,7 +141,7 @@ Partial Public Class wndJigyoDialog
         End Try
     End Sub
     Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        If m_blnEnable = True Then
+        If m_blnEnable = True AndAlso GetActiveRecord() IsNot Nothing Then
             Call SetGridDataValue()
             MyBase.DialogResult = True
             MyBase.Close()

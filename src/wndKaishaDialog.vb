@@ -101,22 +101,24 @@ Partial Public Class wndKaishaDialog
             ' キー押下
             Select Case e.Key
                 ' This is handled at window level in PreviewKeyDown, so Enter never reaches the
-                ' grid or the buttons. It always confirms the active record.
+                ' grid or the OK button. It confirms the active record, unless Cancel has focus.
                 Case Key.Enter, Key.Return
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' Marked handled before the m_blnEnable check, so Enter is also swallowed when
                     ' the list is empty.
                     e.Handled = True
 
                     ' OK処理実行可能の場合のみ
-                    If (m_blnEnable = False) Then
+                    If (m_blnEnable = False) OrElse GetActiveRecord() Is Nothing Then
                         Exit Sub
                     End If
 
                     ' データのフォーカスをセット
                     SetGridDataValue()
 
-                    ' If no data record is active, CompCd and GenzaiNendo become empty strings,
-                    ' yet the dialog still returns True.
+                    ' Reached only with an active data record, so CompCd and GenzaiNendo hold
+                    ' its values.
                     Me.DialogResult = True
                     Me.Close()
 
@@ -144,7 +146,7 @@ Partial Public Class wndKaishaDialog
          (ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
 
         ' OK処理実行可能の場合のみ
-        If (m_blnEnable = False) Then
+        If (m_blnEnable = False) OrElse GetActiveRecord() Is Nothing Then
             Exit Sub
         End If
 

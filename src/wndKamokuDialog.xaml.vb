@@ -192,10 +192,12 @@ Partial Public Class wndKamokuDialog
         Try
             Select Case e.Key
                 Case Input.Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' The key is marked handled before the check, so Enter never reaches the grid
-                    ' or the buttons, even when the list is empty.
+                    ' or the OK button, even when the list is empty.
                     e.Handled = True
-                    If m_blnEnable = False Then
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
                         Return
                     End If
                     ' The selected values must be copied before Close, because the read-only
@@ -223,7 +225,7 @@ Partial Public Class wndKamokuDialog
     Private Sub btnEnter_Click( _
         ByVal sender As System.Object, _
         ByVal e As System.Windows.RoutedEventArgs)
-        If m_blnEnable = False Then
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
             Return
         End If
         Call SetGridDataValue()     'Grid選択時のデータを変数にセット

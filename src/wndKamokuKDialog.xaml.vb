@@ -226,11 +226,13 @@ Partial Public Class wndKamokuKDialog
                 ' PreviewKeyDown tunnels from the window, so Enter confirms the active record
                 ' wherever focus is, including on xbtnCancel, and the grid never sees the key.
                 Case System.Windows.Input.Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     'エンターキーの処理を無効にする。
                     e.Handled = True
                     ' Handled is set before this check, so Enter is consumed even when there is
                     ' nothing to select.
-                    If Not m_blnEnable Then Exit Sub
+                    If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Exit Sub
                     '選択された値をプロパティにセットする！！
                     '現在のセルからコード,名称,内部科目コードを取得してプロパティに
                     SetGridDataValue()
@@ -257,7 +259,7 @@ Partial Public Class wndKamokuKDialog
     '****************************************************************************
     Private Sub btnEnter_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
         ' This also runs on a grid double-click, attached in the Loaded handler.
-        If Not m_blnEnable Then Exit Sub
+        If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Exit Sub
         '選択された値をプロパティにセットする！！
         '現在のセルからコード,名称,内部科目コードを取得してプロパティに
         SetGridDataValue()

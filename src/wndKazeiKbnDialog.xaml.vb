@@ -125,6 +125,8 @@ Partial Public Class wndKazeiKbnDialog
             ' // どのキーをフックするかでイベントを切り替える。
             Select Case e.Key
                 Case Input.Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' // キーイベント終了。
                     e.Handled = True
 

@@ -126,10 +126,12 @@ Partial Public Class wndKazeiKbnMDialog
             ' キーコードにより処理を分岐
             Select Case e.Key
                 Case System.Windows.Input.Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' Marked handled before the empty check, so Enter on an empty list reaches
                     ' neither the grid nor the focused Cancel button.
                     e.Handled = True
-                    If m_blnEnable = False Then
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
                         Return
                     End If
                     ' The result is stored before DialogResult is set, because setting it ends the
@@ -159,7 +161,7 @@ Partial Public Class wndKazeiKbnMDialog
     ''' </history>
     ''' -----------------------------------------------------------------------------
     Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        If m_blnEnable = False Then
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
             Return
         End If
         Call SetGridDataValue()

@@ -198,13 +198,12 @@ Public Class wndKintaiDialog
                     ' Enter is marked handled even when there are no rows, so it never reaches the
                     ' focused control; with no rows, pressing Enter on Cancel does not click it.
                     e.Handled = True
-                    If m_blnEnable = False Then
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
                         Return
                     End If
 
-                    ' Values are copied from the active record before closing. With no active
-                    ' record every text field becomes empty and every numeric field is converted
-                    ' from empty text.
+                    ' Values are copied from the active record, which the check above requires,
+                    ' before closing.
                     SetGridDataValue()
                     Me.DialogResult = True
                     Me.Close()
@@ -225,7 +224,7 @@ Public Class wndKintaiDialog
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub btnEnter_Click(sender As Object, e As Windows.RoutedEventArgs) Handles xbtnEnter.Click
-        If m_blnEnable = False Then
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
             Return
         End If
         SetGridDataValue()

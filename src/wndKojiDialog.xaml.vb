@@ -106,12 +106,14 @@ Partial Public Class wndKojiDialog
             Select Case e.Key
 
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
 
                     ' Enter is marked handled in the preview phase, even when there is no data, so
                     ' the grid never receives the key.
                     e.Handled = True
 
-                    If Not m_blnEnable Then Return
+                    If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Return
 
                     ' Errors are caught inside this call, so the dialog still returns True with
                     ' whatever values were read.
@@ -136,7 +138,7 @@ Partial Public Class wndKojiDialog
     End Sub
 
     Private Sub btnEnter_Click(sender As Object, e As RoutedEventArgs) Handles xbtnEnter.Click
-        If Not m_blnEnable Then Return
+        If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Return
         SetGridDataValue()
         DialogResult = True
         Close()

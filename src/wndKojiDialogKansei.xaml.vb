@@ -152,13 +152,15 @@ Partial Public Class wndKojiDialogKansei
         Try
             Select Case e.Key
                 Case Input.Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     '処理完了
 
                     e.Handled = True
 
                     ' The values are saved before DialogResult is set, because setting
                     ' DialogResult closes the dialog and the caller reads them afterwards.
-                    If m_blnEnable = True Then
+                    If m_blnEnable = True AndAlso GetActiveRecord() IsNot Nothing Then
                         SetGridDataValue()
                         DialogResult = True
                         Me.Close()
@@ -186,7 +188,7 @@ Partial Public Class wndKojiDialogKansei
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        If m_blnEnable = True Then
+        If m_blnEnable = True AndAlso GetActiveRecord() IsNot Nothing Then
             SetGridDataValue()
             DialogResult = True
             Me.Close()

@@ -137,12 +137,14 @@ Partial Public Class wndKojiDialogMisei
         Try
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' Enter is marked handled before the enable check, so it never reaches the
                     ' grid or a button, even when the list is empty. PreviewKeyDown tunnels, so
                     ' the window sees the key before the grid does.
                     e.Handled = True
 
-                    If m_blnEnable = False Then
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
                         Exit Sub
                     End If
 
@@ -169,7 +171,7 @@ Partial Public Class wndKojiDialogMisei
     ''' <param name="sender">イベント発生元オブジェクト</param>
     ''' <param name="e">イベント発生情報</param>
     Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
-        If m_blnEnable = False Then
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
             Exit Sub
         End If
 

@@ -140,11 +140,13 @@ Partial Public Class wndKojiDialogMiseiKimatsu
         Try
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' Handled at the preview stage, so the grid and the buttons never see Enter or
                     ' Escape.
                     e.Handled = True
                     ' With an empty list, Enter is swallowed and the dialog stays open.
-                    If m_blnEnable Then
+                    If m_blnEnable AndAlso GetActiveRecord() IsNot Nothing Then
                         ' フォーカスがあるレコードのコードを取得
                         SetGridDataValue()
                         DialogResult = True
@@ -163,7 +165,7 @@ Partial Public Class wndKojiDialogMiseiKimatsu
         End Try
     End Sub
     Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        If m_blnEnable Then
+        If m_blnEnable AndAlso GetActiveRecord() IsNot Nothing Then
             SetGridDataValue()
             DialogResult = True
             Close()

@@ -118,16 +118,17 @@ Partial Public Class wndKojiDialogR
     Private Sub DialogPreviewKeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles MyBase.PreviewKeyDown
         Try
             Select Case e.Key
-                ' Enter confirms from anywhere in the dialog, not only from the Enter button.
+                ' Enter confirms from anywhere in the dialog but the Cancel button, not only from the Enter button.
                 Case System.Windows.Input.Key.Enter, System.Windows.Input.Key.Return
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     e.Handled = True
                     ' Enter is still swallowed when the list is empty, so the dialog stays open.
-                    If (m_blnEnable = False) Then
+                    If (m_blnEnable = False) OrElse GetActiveRecord() Is Nothing Then
                         Exit Sub
                     End If
 
-                    ' Reads the active record; if none is active, all three values become empty
-                    ' strings.
+                    ' Reads the active record, which the check above requires.
                     Call SetGridDataValue()
 
                     Me.DialogResult = True
@@ -149,7 +150,7 @@ Partial Public Class wndKojiDialogR
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub btnEnter_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
-        If (m_blnEnable = False) Then
+        If (m_blnEnable = False) OrElse GetActiveRecord() Is Nothing Then
             Exit Sub
         End If
 

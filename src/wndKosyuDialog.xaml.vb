@@ -27,8 +27,8 @@ Partial Public Class wndKosyuDialog
     End Property
     Public Property lKoshuCd() As Integer
         Get
-            ' This throws if _KosyuCode is empty, which happens when confirming with no active
-            ' record.
+            ' This throws if _KosyuCode is empty; confirming needs an active record, so it is
+            ' not.
             Return CInt(_KosyuCode)
         End Get
         Set(ByVal Value As Integer)
@@ -88,10 +88,12 @@ Partial Public Class wndKosyuDialog
         Try
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     e.Handled = True
                     ' Enter is marked handled before the check, so with an empty list the key
-                    ' stops here and never reaches the grid or the buttons.
-                    If Not m_blnEnable Then Exit Sub
+                    ' stops here and never reaches the grid or the OK button.
+                    If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Exit Sub
                     SetGridDataValue()
                     Me.DialogResult = True
                     Me.Close()
@@ -108,7 +110,7 @@ Partial Public Class wndKosyuDialog
     End Sub
 
     Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
-        If Not m_blnEnable Then Exit Sub
+        If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Exit Sub
         SetGridDataValue()
         Me.DialogResult = True
         Me.Close()

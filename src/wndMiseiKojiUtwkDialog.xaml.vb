@@ -122,11 +122,13 @@ Partial Public Class wndMiseiKojiUtwkDialog
             Select Case (e.Key)
 
                 Case Key.Enter                                  ' Enterキー
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
 
                     ' 標準ボタン処理を無効に
                     e.Handled = True
                     ' 表示データがない場合は移動しない
-                    If m_blnEnable = False Then
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
                         ' When the grid is empty, Enter is swallowed and the dialog stays open.
                         Exit Sub
                     End If
@@ -156,7 +158,7 @@ Partial Public Class wndMiseiKojiUtwkDialog
     ''' The 確定 button and a grid double-click confirm the active row, as Enter does.
     ''' </summary>
     Private Sub btnEnter_Click(sender As Object, e As RoutedEventArgs) Handles xbtnEnter.Click
-        If m_blnEnable = False Then
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
             Exit Sub
         End If
         SetGridDataValue()

@@ -84,9 +84,11 @@ Partial Public Class wndNendoDialog
         Try
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     '２重に処理が実行されないように即座に制御を取る
                     e.Handled = True
-                    If Not m_blnEnable Then Exit Try
+                    If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Exit Try
                     SetGridDataValue()
                     Me.DialogResult = True
                     Me.Close()
@@ -104,7 +106,7 @@ Partial Public Class wndNendoDialog
     End Sub
 
     Private Sub btnEnter_Click(sender As Object, e As RoutedEventArgs) Handles xbtnEnter.Click
-        If Not m_blnEnable Then Exit Sub
+        If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Exit Sub
         SetGridDataValue()
         Me.DialogResult = True
         Me.Close()
@@ -210,8 +212,8 @@ Partial Public Class wndNendoDialog
 
     Private Sub SetGridDataValue()
         Try
-            ' With no active record, this yields an empty code and year 0, and the dialog still
-            ' returns True.
+            ' With no active record, this yields an empty code and year 0; the confirm paths
+            ' never call it then.
             _NendoCd = GetCellValue("コード")
             _Nendo = CnvCInt(GetCellValue("年度"), 0)
         Catch ex As Exception

@@ -127,10 +127,12 @@ Public Class wndSeikyuDialog
         Try
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on a focused button of the bar is left to that button.
+                    If ckrSelectDialogButton.IsKeyboardFocusWithin Then Exit Select
                     ' Handled in the preview phase so the grid never receives Enter or Escape.
                     ' Enter is consumed even when the list is empty.
                     e.Handled = True
-                    If Me.m_blnEnable Then
+                    If Me.m_blnEnable AndAlso GetActiveRecord() IsNot Nothing Then
                         Call Me.SetGridDataValue()
                         ' Setting DialogResult requires the window to have been shown with
                         ' ShowDialog, otherwise WPF throws.
@@ -226,7 +228,7 @@ Public Class wndSeikyuDialog
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub btnEnter_Click(sender As Object, e As RoutedEventArgs) Handles ckrSelectDialogButton.OnOkClick
-        If Me.m_blnEnable Then
+        If Me.m_blnEnable AndAlso GetActiveRecord() IsNot Nothing Then
             Call Me.SetGridDataValue()
             DialogResult = True
             Me.Close()

@@ -22,8 +22,8 @@ Partial Public Class wndShisanKmkDialog
     Dim _Code As String = "0"
     Public Property lCd() As Integer
         Get
-            ' CInt throws unless _Code holds integer text. After a pick with no active record it
-            ' is empty.
+            ' CInt throws unless _Code holds integer text. A pick needs an active record, so it
+            ' is never empty.
             Return CInt(_Code)
         End Get
         Set(ByVal value As Integer)
@@ -100,16 +100,18 @@ Partial Public Class wndShisanKmkDialog
 
     ''' <summary>
     ''' This runs at window level in the tunneling phase, so Enter and Escape act before the grid
-    ''' sees them, whichever control has focus.
+    ''' sees them, whichever control but the Cancel button has focus.
     ''' </summary>
     Private Sub DialogPreviewKeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles MyBase.PreviewKeyDown
         Try
             Select Case e.Key
                 Case Key.Enter Or Key.Return
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' The key is marked handled even with no rows, so Enter never reaches the
                     ' grid.
                     e.Handled = True
-                    If m_blnEnable = False Then
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
                         Exit Select
                     End If
                     ' Values are copied from the active record before closing. The caller reads
@@ -128,7 +130,7 @@ Partial Public Class wndShisanKmkDialog
     End Sub
 
     Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        If m_blnEnable = False Then
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
             Exit Sub
         End If
         Call SetGridDataValue()

@@ -173,11 +173,13 @@ Public Class wndShoZokBuDialog
             ' the grid or a button can act on them.
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     e.Handled = True '処理済みにする
 
                     ' Enter is marked handled even when the list is empty. In that case it does
                     ' nothing.
-                    If m_blnEnable Then
+                    If m_blnEnable AndAlso GetActiveRecord() IsNot Nothing Then
                         'データを呼び出し元へセットし、画面を閉じる。
                         SetGridDataValue()
                         Me.DialogResult = True
@@ -200,7 +202,7 @@ Public Class wndShoZokBuDialog
 
 #Region "btnEnter_Click確定ボタン"
     Private Sub btnEnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
-        If m_blnEnable Then
+        If m_blnEnable AndAlso GetActiveRecord() IsNot Nothing Then
             SetGridDataValue()
             Me.DialogResult = True
             Me.Close()

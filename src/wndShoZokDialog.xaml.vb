@@ -136,10 +136,12 @@ Public Class wndShoZokDialog
             Select Case e.Key
                 ' Enter is marked handled even with no rows, but it only confirms when rows exist.
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     'EnterKeyの場合OK処理
                     e.Handled = True
                     '移動可能データがない場合実行はしない
-                    If m_blnEnable = False Then Return
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then Return
                     'OK処理
                     SetGridDataValue()
                     ' The result is set only after the code and name are copied from the active
@@ -161,7 +163,7 @@ Public Class wndShoZokDialog
     End Sub
 
     Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
-        If m_blnEnable = False Then Return
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then Return
         SetGridDataValue()
         Me.DialogResult = True
         Me.Close()

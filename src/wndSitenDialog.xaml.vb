@@ -133,10 +133,12 @@ Partial Public Class wndSitenDialog
         Try
             Select Case e.Key
                 Case Input.Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     e.Handled = True
                     ' Enter is marked handled even on an empty list, so the key never reaches the
                     ' grid and the dialog does not close.
-                    If Me.m_blnEnable = False Then : Exit Sub : End If
+                    If Me.m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then : Exit Sub : End If
                     ' Copy the values before setting DialogResult, because setting it closes a
                     ' modal window.
                     Call SetGridDataValue()
@@ -153,7 +155,7 @@ Partial Public Class wndSitenDialog
     End Sub
 
     Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        If Me.m_blnEnable = False Then : Exit Sub : End If
+        If Me.m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then : Exit Sub : End If
         Call SetGridDataValue()
         Me.DialogResult = True
         Me.Close()

@@ -252,12 +252,14 @@ Partial Public Class wndSyainDialog : Inherits ComDialog
         Try
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' エンター処理
                     ' キーイベントを1度のきりにする（処理がない場合は重ねて処理されるので必要）
                     e.Handled = True
 
                     ' 処理をスキップ
-                    If Me.m_blnEnable = False Then
+                    If Me.m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
                         ' With no data there is no record to return, so Enter does nothing; the
                         ' key is still marked handled.
                         Exit Sub
@@ -303,7 +305,7 @@ Partial Public Class wndSyainDialog : Inherits ComDialog
     '<param name="e"></param>
     Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles xbtnEnter.Click
         ' 処理をスキップ
-        If Me.m_blnEnable = False Then
+        If Me.m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
             Exit Sub
         End If
 

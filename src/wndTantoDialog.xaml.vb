@@ -102,17 +102,18 @@ Partial Public Class wndTantoDialog
         Try
             Select Case e.Key
                 Case Key.Enter     '決定
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' Enter is consumed even when there is no data, so it never reaches the grid
-                    ' or the buttons.
+                    ' or the OK button.
                     e.Handled = True
                     'データがない場合終了
-                    If m_blnEnable = False Then
+                    If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
                         Exit Sub
                     End If
                     '内容を設定
                     SetGridDataValue()
-                    ' If no record is active, the name comes back empty while DialogResult is
-                    ' still True.
+                    ' Reached only with an active record, so the values are that record's.
                     Me.DialogResult = True
                     Me.Close()
 
@@ -131,7 +132,7 @@ Partial Public Class wndTantoDialog
     ''' 決定ボタンクリック・グリッドのダブルクリック イベント
     ''' </summary>
     Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        If m_blnEnable = False Then
+        If m_blnEnable = False OrElse GetActiveRecord() Is Nothing Then
             Exit Sub
         End If
         SetGridDataValue()

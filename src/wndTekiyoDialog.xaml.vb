@@ -155,12 +155,14 @@ Partial Public Class wndTekiyoDialog
                 ' Handled is set before the check, so Enter never reaches the grid, even when
                 ' confirming is disabled.
                 Case Input.Key.Enter, Input.Key.Return
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' ENTERキーの場合
                     e.Handled = True
                     ' ボタンが使用不可なら処理を行わないようにする
                     ' ※xamDataGridのフィルタなどでキー操作を行った場合にダイアログも
                     ' 　閉じてしまう不具合の一時対応処置 
-                    If Not m_blnEnable Then
+                    If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then
                         Exit Sub
                     End If
                     ' Values are copied before DialogResult is set, because setting
@@ -184,7 +186,7 @@ Partial Public Class wndTekiyoDialog
     End Sub
 
     Private Sub btnEnter_Click(sender As Object, e As RoutedEventArgs) Handles xbtnEnter.Click
-        If Not m_blnEnable Then
+        If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then
             Exit Sub
         End If
         Me.SetGridDataValue()

@@ -91,12 +91,14 @@ Partial Public Class wndUnitDialog
 
             Select Case e.Key
                 Case Input.Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' Marked handled during the preview pass so the grid never processes Enter
                     ' itself. With no data, Enter is swallowed and the dialog stays open.
                     e.Handled = True
 
                     '確定
-                    If (m_blnEnable = False) Then
+                    If (m_blnEnable = False) OrElse GetActiveRecord() Is Nothing Then
                         Exit Sub
                     End If
                     ' 画面の選択されているデータを取得
@@ -128,7 +130,7 @@ Partial Public Class wndUnitDialog
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub btnEnter_Click(sender As Object, e As Windows.RoutedEventArgs)
-        If (m_blnEnable = False) Then
+        If (m_blnEnable = False) OrElse GetActiveRecord() Is Nothing Then
             Exit Sub
         End If
         Call SetGridDataValue()

@@ -136,10 +136,12 @@ Partial Public Class wndHojoDialog
         Try
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' Enter is marked handled before the check, so it never reaches the grid, even
                     ' when the list is empty and nothing is returned.
                     e.Handled = True
-                    If Not m_blnEnable Then Return
+                    If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Return
                     SetGridDataValue()
                     Me.DialogResult = True
                     Me.Close()
@@ -159,7 +161,7 @@ Partial Public Class wndHojoDialog
     ''' <param name="sender">オブジェクト</param>
     ''' <param name="e">引数データ</param>
     Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        If Not m_blnEnable Then Return
+        If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Return
         SetGridDataValue()
         Me.DialogResult = True
         Me.Close()

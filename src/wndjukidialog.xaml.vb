@@ -111,10 +111,12 @@ Partial Public Class wndJukiDialog
         Try
             Select Case e.Key
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' Enter is handled before the check, so it never moves the grid, even when
                     ' nothing can be returned.
                     e.Handled = True
-                    If Not m_blnEnable Then Return
+                    If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Return
                     SetGridDataValue()
                     Me.DialogResult = True
                     Me.Close()
@@ -134,7 +136,7 @@ Partial Public Class wndJukiDialog
     ''' <param name="sender">オブジェクト</param>
     ''' <param name="e">引数データ</param>
     Private Sub btnEnter_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        If Not m_blnEnable Then Return
+        If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then Return
         SetGridDataValue()
         Me.DialogResult = True
         Me.Close()

@@ -13,8 +13,8 @@ Partial Public Class wndKamokuNDialog
     ' 科目コード
     Private _Code As String = "0"
     ''' <summary>
-    ''' The value is stored as text and converted back to Integer on read. After a confirmation with
-    ''' no active row the text is empty, and this getter then throws.
+    ''' The value is stored as text and converted back to Integer on read. A confirmation needs an
+    ''' active row, so the text is never empty.
     ''' </summary>
     Public Property sKmkCd() As Integer
         Get
@@ -165,12 +165,14 @@ Partial Public Class wndKamokuNDialog
         Try
             Select Case e.Key
                 Case System.Windows.Input.Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     ' The key is marked handled before the row check, so Enter never reaches the
                     ' grid even when nothing can be chosen.
                     e.Handled = True
                     ' With an empty list, Enter is ignored and the dialog stays open. Only Escape
                     ' or the cancel button close it.
-                    If Not m_blnEnable Then
+                    If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then
                         Return
                     End If
                     SetGridDataValue()
@@ -187,7 +189,7 @@ Partial Public Class wndKamokuNDialog
     End Sub
     Private Sub btnEnter_Click(ByVal sender As System.Object, _
                                ByVal e As System.Windows.RoutedEventArgs)
-        If Not m_blnEnable Then
+        If Not m_blnEnable OrElse GetActiveRecord() Is Nothing Then
             Return
         End If
         SetGridDataValue()

@@ -139,11 +139,13 @@ Partial Public Class wndKyuyoKomokuDialog
                 ' The Enter key is handled at window level before the grid sees it. It is marked
                 ' handled even when the list is empty, so it then does nothing.
                 Case Key.Enter
+                    ' Enter on the focused Cancel button is left to that button.
+                    If xbtnCancel.IsKeyboardFocused Then Exit Select
                     '確定
                     e.Handled = True
 
                     '使用不可の場合、Exit
-                    If Not Me.m_blnEnable Then Exit Sub
+                    If Not Me.m_blnEnable OrElse GetActiveRecord() Is Nothing Then Exit Sub
 
                     '確定処理
                     SetGridDataValue()
@@ -170,7 +172,7 @@ Partial Public Class wndKyuyoKomokuDialog
     ''' 確定ボタンクリック・グリッドのダブルクリック処理
     ''' </summary>
     Private Sub btnEnter_Click(sender As Object, e As System.Windows.RoutedEventArgs)
-        If Not Me.m_blnEnable Then Exit Sub
+        If Not Me.m_blnEnable OrElse GetActiveRecord() Is Nothing Then Exit Sub
         SetGridDataValue()
         Me.DialogResult = True
         Me.Close()
