@@ -190,7 +190,7 @@ Public Class wndCompGinkoDialog
     ''' </summary>
     Private Sub setGridSelection()
 
-        If Not _Cd.Equals("0") Then
+        If Not _Cd.Equals(0) Then
 
             Dim blnSetCd As Boolean = False
 

@@ -204,7 +204,7 @@ Partial Public Class wndGinkoDialog
     End Sub
 
     Private Sub setGridSelection()
-        If (_GinkoCd.Equals("0") = False) Then
+        If (_GinkoCd.Equals(0) = False) Then
             Dim loopNo As Boolean = False
             For i As Integer = 0 To xdgdDialog.Records.Count - 1
                 Dim sRecord = CType(xdgdDialog.Records(i), DataRecord)

@@ -460,7 +460,8 @@ Partial Public Class wndHinmeiDialog
 
             Me.Title = "品名一覧"
             ' In 工種 mode the rows come from KF23, mapped onto the KF15 column names. Account and
-            ' tax fields are fixed at 0, and both price columns hold 単価 with no division by 100.
+            ' tax fields are fixed at 0. 単価 is the shown price, and 単価1 holds it in hundredths
+            ' as KF15 does.
             If IsFilteringKoshu Then
                 If rbKoshu.IsChecked Then
                     strSelectSQL = "SELECT "
@@ -468,7 +469,7 @@ Partial Public Class wndHinmeiDialog
                     strSelectSQL &= ", 工種名 AS 品名摘要"
                     strSelectSQL &= ", 単位 AS 単位名"
                     strSelectSQL &= ", 単価 AS 変換単価"
-                    strSelectSQL &= ", 単価 AS 単価1"
+                    strSelectSQL &= ", 単価 * 100 AS 単価1"
                     strSelectSQL &= ", '' AS カナ名称"
                     strSelectSQL &= ", 0 AS 借方内部科目コード"
                     strSelectSQL &= ", 0 AS 借方補助コード"
@@ -573,7 +574,7 @@ both:
                 ntbl.Columns.Add("品名摘要コード", GetType(String))
                 ntbl.Columns.Add("品名摘要", GetType(String))
                 ntbl.Columns.Add("単位名", GetType(String))
-                ntbl.Columns.Add("変換単価", GetType(Long))
+                ntbl.Columns.Add("変換単価", GetType(Decimal))
                 ntbl.Columns.Add("単価1", GetType(Long))
                 ntbl.Columns.Add("カナ名称", GetType(String))
                 ntbl.Columns.Add("借方内部科目コード", GetType(Int16))

@@ -104,8 +104,9 @@ Partial Public Class wndKazeiKbnDialog
                 Me.xbtnEnter.IsEnabled = False
                 Me.xbtnCancel.Focus()
             End If
-            ' Runs after the grid is filled, using the code the caller set through CodeValue.
-            setGridSelection()
+            ' Runs after the grid is filled, using the code the caller set through CodeValue. An
+            ' empty grid has no row to select.
+            If xdgdDialog.Rows.Count > 0 Then setGridSelection()
             ' A double-click reaches btnEnter_Click with the grid as sender, so the click filters
             ' in that method apply.
             AddHandler xdgdDialog.MouseDoubleClick, AddressOf btnEnter_Click
@@ -136,11 +137,11 @@ Partial Public Class wndKazeiKbnDialog
                         Exit Sub
                     End If
 
-                    Me.DialogResult = True
-
-                    ' The caller reads the chosen code through CodeValue.
+                    ' The caller reads the chosen code through CodeValue. Setting DialogResult
+                    ' closes the dialog, so it is set only once a code was read.
                     _Code = SetGridDataValue()
                     If _Code.Length > 0 Then
+                        Me.DialogResult = True
                         Me.Close()
                     End If
 
@@ -187,9 +188,9 @@ Partial Public Class wndKazeiKbnDialog
             End If
 
 
-            Me.DialogResult = True
             _Code = SetGridDataValue()
             If _Code.Length > 0 Then
+                Me.DialogResult = True
                 Me.Close()
             End If
 

@@ -360,10 +360,9 @@ Public Class wndKintaiDialog
 
                 strSelect += " FROM SF200 H "
 
-                ' Here the status condition sits in the ON clause of a LEFT JOIN, so unlike types
-                ' 1 and 2 it does not remove SF200 rows; rows without a match just carry NULL
-                ' SF010 columns.
-                strSelect += " LEFT JOIN SF010 "
+                ' The status condition sits in the ON clause of an inner join, so as in types 1
+                ' and 2 it removes the SF200 rows that fail it.
+                strSelect += " INNER JOIN SF010 "
                 strSelect += "  ON H.会社コード = SF010.会社コード "
                 strSelect += "  AND H.処理月数 = SF010.処理月数 "
                 strSelect += "  AND (就労状況 = 1 OR (就労状況 = 3 AND SF010.休職者処理区分 = 1)) "
@@ -439,15 +438,6 @@ Public Class wndKintaiDialog
                 strSelect += " ORDER BY 社員コード"
 
             End If
-
-
-            Dim sbMsg As StringBuilder = New StringBuilder()
-            sbMsg.AppendLine(String.Format("comcode:{0}", _CompCode))
-            sbMsg.AppendLine(String.Format("type:{0}", _Type))
-            sbMsg.AppendLine(String.Format("shorimon:{0}", _SyoriMon))
-            sbMsg.AppendLine("")
-            sbMsg.AppendLine(String.Format("{0}", strSelect))
-            ElrezoMessage.ShowInfomation(sbMsg.ToString())
 
 
             Dim DataTable As DataTable = con.GetDataTable(strSelect)

@@ -367,11 +367,11 @@ Partial Public Class wndKojiDialogKansei
 
                 If IsEditMode = ENM_EDIT_MODE.Add Then
 
-                    ' The lists hold 19 entries, indexes 0 to 18, so iCnt - 1 reaches index 17 at
-                    ' most. IsShoriMonth must be at least 1 here; at 0 the first read uses index
+                    ' The lists hold 19 entries, indexes 0 to 18, so iCnt - 1 reaches the last index,
+                    ' 18. IsShoriMonth must be at least 1 here; at 0 the first read uses index
                     ' -1, throws, and the outer Catch leaves the grid empty. For example,
-                    ' IsShoriMonth = 3 checks indexes 2 to 17 of both lists.
-                    For iCnt As Integer = IsShoriMonth To 18
+                    ' IsShoriMonth = 3 checks indexes 2 to 18 of both lists.
+                    For iCnt As Integer = IsShoriMonth To 19
                         If lstShiwakeNum(iCnt - 1) <> 0 Then
                             contFlg = True
                             Exit For
@@ -395,7 +395,7 @@ Partial Public Class wndKojiDialogKansei
                     ' Delete mode starts one month later, so a transfer in the processing month
                     ' itself does not exclude the job and only later months do. IsShoriMonth = 0
                     ' is allowed here because the loop then starts at 1.
-                    For iCnt As Integer = IsShoriMonth + 1 To 18
+                    For iCnt As Integer = IsShoriMonth + 1 To 19
                         If lstShiwakeNum(iCnt - 1) <> 0 Then
                             contFlg = True
                             Exit For

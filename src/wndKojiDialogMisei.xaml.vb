@@ -372,13 +372,13 @@ Partial Public Class wndKojiDialogMisei
                 If IsEditMode = ENM_EDIT_MODE.Add Then
 
                     ' 未計上の場合
-                    For cntLoop As Integer = IsShoriMonth To 18
+                    For cntLoop As Integer = IsShoriMonth To 19
 
                         ' 月毎の振替日付チェック
                         If lstPayableDay(cntLoop - 1) <> 0 Then
                             ' Any transfer date from the processing month onward means the cost is
                             ' already booked, so the project is left out. With IsShoriMonth = 3
-                            ' the checked slots are 3 to 18, which are indices 2 to 17.
+                            ' the checked slots are 3 to 19, which are indices 2 to 18.
                             ' IsShoriMonth must be at least 1 here; at 0 the index is -1, the
                             ' exception reaches the Catch below and no rows are bound.
                             blnShoriFlg = True
@@ -406,13 +406,13 @@ Partial Public Class wndKojiDialogMisei
 
                 Else
                     ' 計上済みの場合
-                    For cntLoop As Integer = IsShoriMonth + 1 To 18
+                    For cntLoop As Integer = IsShoriMonth + 1 To 19
 
                         ' 月毎の振替日付チェック
                         If lstPayableDay(cntLoop - 1) <> 0 Then
                             ' Booked mode starts one slot later. A date in the processing month
                             ' itself is expected, and only a date in a later slot excludes the
-                            ' project. With IsShoriMonth = 3 slots 4 to 18 are checked; with 18
+                            ' project. With IsShoriMonth = 3 slots 4 to 19 are checked; with 19
                             ' the loop does not run.
                             blnShoriFlg = True
                             Exit For

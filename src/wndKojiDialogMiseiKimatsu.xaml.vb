@@ -334,10 +334,10 @@ Partial Public Class wndKojiDialogMiseiKimatsu
                     ' 12 is the closing (決算) entry, and 13-18 are next-period months 1-6.
                     ' IsShoriMonth must be 1 or more, since 0 would read index -1 and throw into
                     ' the catch below, leaving the grid unbound.
-                    For i As Integer = Me.IsShoriMonth To 18
+                    For i As Integer = Me.IsShoriMonth To 19
                         ' In Add mode a job is left out if either transfer list holds any non-zero
                         ' value from the processing month onward. For example, with IsShoriMonth
-                        ' 4, indices 3 to 17 are checked.
+                        ' 4, indices 3 to 18 are checked.
                         If KiboLis(i - 1) <> 0 Then
                             IsDel = True
                             Exit For
@@ -379,7 +379,7 @@ Partial Public Class wndKojiDialogMiseiKimatsu
                     ' In Del mode only later months are checked, starting one past the processing
                     ' month, and only the work-in-progress list. A value in the processing month
                     ' itself is what marks the job as booked, so it must not exclude it.
-                    For i As Integer = Me.IsShoriMonth + 1 To 18
+                    For i As Integer = Me.IsShoriMonth + 1 To 19
                         ' Index 15 (next period month 3) excludes only on a positive value; a
                         ' negative value there still lets the job through.
                         If i = 16 Then

@@ -174,6 +174,8 @@ Partial Public Class wndKosyuDialog
                 ' reloaded view is bound.
                 Me.xdgdDialog.DataSource = Nothing
                 SetDataSource()
+                ' A list that was empty at load had the Enter button disabled.
+                Me.xbtnEnter.IsEnabled = m_blnEnable
 
                 ' Pointing the code at the new category makes the reload select the row just
                 ' added.

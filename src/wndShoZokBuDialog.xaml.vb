@@ -223,7 +223,7 @@ Public Class wndShoZokBuDialog
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub setGridSelection()
-        If Not _BuCd.Equals("0") Then
+        If Not _BuCd.Equals(0) Then
             Dim m_bCheck As Boolean = False
 
             '初期フォーカスアイテムがある場合、対象のレコードへ遷移

@@ -185,7 +185,7 @@ Public Class wndShoZokDialog
     ''' </summary>
     Private Sub setGridSelection()
 
-        If Not _BuKaCd.Equals("0") Then
+        If Not _BuKaCd.Equals(0) Then
 
             Dim blnSetBuKaCd As Boolean = False
 

@@ -247,7 +247,7 @@ Public Class wndShoZokKaDialog
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub setGridSelection()
-        If Not _BuCd.Equals("0") Then
+        If Not _BuCd.Equals(0) Then
             Dim m_bCheck As Boolean = False
 
             '初期フォーカスアイテムがある場合、対象のレコードへ遷移

@@ -174,7 +174,7 @@ Partial Public Class wndSitenDialog
     ''' <remarks></remarks>
     Private Sub setGridSelection()
         '前回の選択行を設定
-        If _pGinkoCd.Equals("0") = False Then
+        If _pGinkoCd.Equals(0) = False Then
             Dim blnSelect As Boolean = False
             ' Rows are matched by the text of the コード column against pSitenCd, and the first match
             ' wins.

@@ -478,7 +478,7 @@ Partial Public Class wndSyainDialog : Inherits ComDialog
                     strSql = strSql & " , K.品名摘要 AS 職種名"
                     strSql = strSql & " , J.予定日当原価 AS 予定日当原価 "
                     strSql = strSql & " FROM SF200 H "
-                    strSql = strSql & " LEFT JOIN SF010 "
+                    strSql = strSql & " INNER JOIN SF010 "
                     strSql = strSql & "  ON H.会社コード = SF010.会社コード "
                     strSql = strSql & "  AND H.処理月数 = SF010.処理月数 "
                     strSql = strSql & "  AND (就労状況 = 1 OR (就労状況 = 3 AND SF010.休職者処理区分 = 1)) "    ' 【2105変更】 休職者入力区分２での変更対応 20150615
@@ -489,7 +489,7 @@ Partial Public Class wndSyainDialog : Inherits ComDialog
                     ' KF15 is read from the database named by InitialDatabaseCom, not from the
                     ' connection's own database, and only rows with データ区分 = 10 can match.
                     strSql = strSql & " LEFT JOIN " & ELREZOConnectionInfo.InitialDatabaseCom & ".dbo.KF15 AS K "
-                    ' Because all of these are LEFT JOINs, an employee with no matching SF030 or
+                    ' Because the SF030 and KF15 joins are LEFT JOINs, an employee with no matching SF030 or
                     ' KF15 row still appears, with empty columns in their place.
                     strSql = strSql & " ON (K.品名摘要コード = J.職種コード AND データ区分 = 10) "
                     strSql = strSql & " WHERE H.会社コード = " & _CompCode.ToString & " AND "

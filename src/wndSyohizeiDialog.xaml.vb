@@ -506,7 +506,6 @@ Public Class wndSyohizeiDialog
                                             xtxtUchiZei.Focus()
                                         End If
                                         ''EnterとタブチェックVer13.03終了'
-                                        xbtnEnter.Focus()
                                     Else
                                         xtxtUchiZei.Text = ""
                                         xbtnEnter.Focus()
@@ -560,9 +559,11 @@ Public Class wndSyohizeiDialog
                     Return
             End Select
 
+            ' A new rate recalculates only the boxes that hold a tax, so the kind the user kept
+            ' stays the only one set.
             If blnUpdate Then
-                CalcSotozei()
-                CalcUtizei()
+                If CnvCDec(xtxtSotoZei.Text, 0) <> 0 Then CalcSotozei()
+                If CnvCDec(xtxtUchiZei.Text, 0) <> 0 Then CalcUtizei()
             End If
 
         Catch ex As Exception
@@ -1073,12 +1074,13 @@ Public Class wndSyohizeiDialog
 
         SetKazeiKbnProc = True
 
-        m_stcKazeiKbn = m_stKF31.pKbnRName
+        ' An empty or rejected code shows no name, not the previous code's.
+        If m_sKazeiKbn > 0 Then m_stcKazeiKbn = m_stKF31.pKbnRName
         xtxtKazeiKbnName.Text = m_stcKazeiKbn
 
         ' m_sKazeiKbn stays 0 or -1 for an empty or rejected code, which keeps the tax buttons
-        ' disabled. CInt throws if cKazeiKbn is not numeric.
-        If m_sKazeiKbn > 0 And CheckKazeiKbn(CInt(m_pstGetShozei.cKazeiKbn)) Then
+        ' disabled. cKazeiKbn is converted only for an accepted code, which wrote it.
+        If m_sKazeiKbn > 0 AndAlso CheckKazeiKbn(CInt(m_pstGetShozei.cKazeiKbn)) Then
             ' Taxes are filled in only when both are zero, so taxes passed by the caller or typed
             ' by the user survive a change of code.
             If m_pstGetShozei.dSotoZei = 0 And m_pstGetShozei.dUchiZei = 0 Then
