@@ -769,14 +769,14 @@ Public Class wndSyohizeiDialog
             ' 課税区分検証
             ValidateKazeiKbn()
 
-            ' Only the kind of tax that is currently non-zero is recalculated, so the user's
-            ' choice between exclusive and inclusive tax is kept. SetKazeiKbnProc has already
-            ' filled both when both were zero.
+            ' Only the box that holds a tax is recalculated, so the user's choice between
+            ' exclusive and inclusive tax is kept whichever box shows which kind. SetKazeiKbnProc
+            ' has already filled both when both were zero.
             If SetKazeiKbnProc() Then
-                If m_pstGetShozei.dSotoZei <> 0 Then
+                If CnvCDec(xtxtSotoZei.Text, 0) <> 0 Then
                     CalcSotozei()
                 End If
-                If m_pstGetShozei.dUchiZei <> 0 Then
+                If CnvCDec(xtxtUchiZei.Text, 0) <> 0 Then
                     CalcUtizei()
                 End If
             End If
