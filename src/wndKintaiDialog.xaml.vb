@@ -8,7 +8,6 @@ Imports CKRBASELIBRARY
 Imports System.ComponentModel
 Imports Infragistics.Windows.Editors
 Imports Infragistics.Windows.DataPresenter
-Imports System.Text
 
 
 Imports System
