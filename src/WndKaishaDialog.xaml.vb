@@ -1,5 +1,5 @@
 ''' <summary>
-''' Merges with the Partial declaration in WndKaishaLIST.vb, where the members live.
+''' Merges with the Partial declaration in wndKaishaDialog.vb, where the members live.
 ''' </summary>
 Public Class wndKaishaDialog
 End Class
