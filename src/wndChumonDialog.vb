@@ -253,7 +253,7 @@ Partial Public Class wndChumonDialog
             ' ダイアログタイトル
             Title = "注文書一覧"
 
-            Select Case Me._Type
+            Select Case Me.Type
                 Case 0
                     ' 複数の未払情報を持つ注文書を抽出する
                     strbSql = "SELECT "
@@ -273,7 +273,7 @@ Partial Public Class wndChumonDialog
                     strbSql &= ", 未払科目コード"                 ' 未払科目コード
                     strbSql &= " FROM KF66"
                     ' Both bounds are inclusive and are written into the SQL text as integers.
-                    strbSql &= String.Format(" WHERE 工事コード BETWEEN {0} AND {1}", Me._IsKojiCodeSt, Me._IsKojiCodeEd)
+                    strbSql &= String.Format(" WHERE 工事コード BETWEEN {0} AND {1}", Me.IsKojiCodeSt, Me.IsKojiCodeEd)
                     strbSql &= " ORDER BY KF66.工事コード, 業者名称, 注文番号, 発行区分"
 
                 Case 1

@@ -16,8 +16,8 @@ Imports CKRCOMCONTROL
 Partial Public Class wndChumonDialog1
 #Region "定数"
     ''' <summary>
-    ''' These values match the _DspOrder numbers set by the radio button handlers, and SetDataSource
-    ''' picks its ORDER BY from those numbers, so the two must stay aligned.
+    ''' The sort orders that DspOrder holds, as plain integers, so a caller may pass the number. The
+    ''' radio button handlers set them, and SetDataSource picks its ORDER BY from them.
     ''' </summary>
     Enum ENM_SHORI_KBN
         HacchuNo = 0
@@ -114,7 +114,7 @@ Partial Public Class wndChumonDialog1
         Me._IsChumonNoSt = 0
         ' The default range 0 to 9999999 lists every order number unless the caller narrows it.
         Me._IsChumonNoEd = 9999999
-        Me._DspOrder = 0
+        Me._DspOrder = ENM_SHORI_KBN.HacchuNo
         AddHandler elrezoSelectDialogButton.OnOkClick, AddressOf btnEnter_Click
     End Sub
 
@@ -191,7 +191,7 @@ Partial Public Class wndChumonDialog1
             Cursor = Cursors.Wait
             ' Changing the order reloads the data, which replaces the data source and updates
             ' m_blnEnable.
-            _DspOrder = 0
+            _DspOrder = ENM_SHORI_KBN.HacchuNo
             SetDataSource()
         Catch ex As Exception
             Call ElrezoMessage.ShowErrorMessage(ex, "")
@@ -206,7 +206,7 @@ Partial Public Class wndChumonDialog1
     Private Sub rbKojiCd_Checked(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles rbKojiCd.Checked
         Try
             Cursor = Cursors.Wait
-            _DspOrder = 1
+            _DspOrder = ENM_SHORI_KBN.KojiCd
             SetDataSource()
         Catch ex As Exception
             Call ElrezoMessage.ShowErrorMessage(ex, "")
@@ -221,7 +221,7 @@ Partial Public Class wndChumonDialog1
     Private Sub rbGyosha_Checked(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles rbGyosha.Checked
         Try
             Cursor = Cursors.Wait
-            _DspOrder = 2
+            _DspOrder = ENM_SHORI_KBN.Gyosha
             SetDataSource()
         Catch ex As Exception
             Call ElrezoMessage.ShowErrorMessage(ex, "")
@@ -329,9 +329,9 @@ Partial Public Class wndChumonDialog1
             ' Order value 0, and any value other than 1 or 2, sorts by order number. The extra
             ' keys fix the order of rows that share the leading key.
             Select Case _DspOrder
-                Case 1
+                Case ENM_SHORI_KBN.KojiCd
                     strSQL &= " ORDER BY KF66.工事コード, 注文番号, 発行区分, 未払科目コード, 業者コード"
-                Case 2
+                Case ENM_SHORI_KBN.Gyosha
                     strSQL &= " ORDER BY 未払科目コード, 業者コード, KF66.工事コード, 注文番号, 発行区分"
                 Case Else
                     strSQL &= " ORDER BY 注文番号, 発行区分, KF66.工事コード, 未払科目コード, 業者コード"

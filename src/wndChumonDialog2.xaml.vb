@@ -61,12 +61,12 @@ Partial Public Class wndChumonDialog2
     Public Sub New()
         InitializeComponent()
         ' This overrides the property initializer of 0.
-        _Type = 1
-        _IsChumonNoSt = 0
+        Type = 1
+        IsChumonNoSt = 0
         ' Together with the start of 0, this default upper bound lets the query include every
         ' order up to seven digits.
-        _IsChumonNoEd = 9999999
-        _DspOrder = 0
+        IsChumonNoEd = 9999999
+        DspOrder = ENM_SHORI_KBN.HacchuNo
     End Sub
 #End Region
 
@@ -151,7 +151,7 @@ Partial Public Class wndChumonDialog2
         Try
             Me.Cursor = Cursors.Wait
             ' Changing the order runs the query again rather than sorting inside the grid.
-            _DspOrder = ENM_SHORI_KBN.HacchuNo
+            DspOrder = ENM_SHORI_KBN.HacchuNo
             '明細表示
             '-----------------------------------------------------------------------
             ' データソース設定
@@ -169,7 +169,7 @@ Partial Public Class wndChumonDialog2
 
         Try
             Me.Cursor = Cursors.Wait
-            _DspOrder = ENM_SHORI_KBN.KojiCd
+            DspOrder = ENM_SHORI_KBN.KojiCd
             '明細表示
             '-----------------------------------------------------------------------
             ' データソース設定
@@ -187,7 +187,7 @@ Partial Public Class wndChumonDialog2
 
         Try
             Me.Cursor = Cursors.Wait
-            _DspOrder = ENM_SHORI_KBN.Gyosha
+            DspOrder = ENM_SHORI_KBN.Gyosha
             '明細表示
             '-----------------------------------------------------------------------
             ' データソース設定
@@ -284,7 +284,7 @@ Partial Public Class wndChumonDialog2
 
             ' Only type 2 builds a SELECT. The other types leave the text empty, so callers need
             ' Type = 2 before showing the dialog.
-            Select Case _Type
+            Select Case Type
                 Case 2
                     _strSQL = "SELECT "
                     ' DISTINCT applies to the whole selected row, so an order appears once for
@@ -303,7 +303,7 @@ Partial Public Class wndChumonDialog2
                     _strSQL &= String.Format(" RIGHT JOIN {0}.dbo.KF22 AS KF22 ON KF22.工事コード = KF66.工事コード", CKRBASELIBRARY.ELREZOConnectionInfo.InitialDatabaseCom)
                     ' BETWEEN includes both ends, so the defaults 0 and 9999999 cover every order
                     ' number of up to seven digits.
-                    _strSQL &= String.Format(" WHERE 注文番号 BETWEEN {0} AND {1}", _IsChumonNoSt, _IsChumonNoEd)
+                    _strSQL &= String.Format(" WHERE 注文番号 BETWEEN {0} AND {1}", IsChumonNoSt, IsChumonNoEd)
 
                 Case 0
                 Case 1
@@ -314,7 +314,7 @@ Partial Public Class wndChumonDialog2
 
             ' Else covers HacchuNo and any other value. Each ordering ends with the remaining key
             ' columns, so rows that tie on the chosen key still come in a fixed order.
-            Select Case _DspOrder
+            Select Case DspOrder
                 Case ENM_SHORI_KBN.KojiCd
                     _strSQL &= " ORDER BY KF66.工事コード, 注文番号, 発行区分, 未払科目コード, 業者コード"
                 Case ENM_SHORI_KBN.Gyosha

@@ -62,7 +62,7 @@ Partial Public Class wndChumonDialog3
     Private _IsKojiCodeSt As Integer = 0
     Public Property IsKojiCodeSt() As Integer
         Get
-            Return CInt(_IsKojiCodeSt)
+            Return _IsKojiCodeSt
         End Get
         Set(ByVal Value As Integer)
             _IsKojiCodeSt = Value
@@ -71,7 +71,7 @@ Partial Public Class wndChumonDialog3
     Private _IsKojiCodeEd As Integer
     Public Property IsKojiCodeEd() As Integer
         Get
-            Return CInt(_IsKojiCodeEd)
+            Return _IsKojiCodeEd
         End Get
         Set(ByVal Value As Integer)
             _IsKojiCodeEd = Value
@@ -94,7 +94,7 @@ Partial Public Class wndChumonDialog3
         ' Defaults select every project code until the caller narrows the range.
         _IsKojiCodeSt = 0
         _IsKojiCodeEd = 9999999
-        _DspOrder = 0
+        _DspOrder = ENM_SHORI_KBN.HacchuNo
     End Sub
     ''' <summary>
     ''' ダイアログ初期表示時、データソース設定

@@ -19,8 +19,8 @@ Public Class wndSeikyuDialog
 #Region "定数定義"
 
     ''' <summary>
-    ''' SetDataSource compares DspOrder with these as plain integers (HacchuNo=0, KojiCd=1,
-    ''' Gyosha=2). Reordering the members changes which sort each radio button selects.
+    ''' The sort orders that DspOrder holds, as plain integers (HacchuNo=0, KojiCd=1, Gyosha=2), so
+    ''' a caller may pass the number. Renumbering the members changes what those numbers select.
     ''' </summary>
     Public Enum ENM_SHORI_KBN
         HacchuNo
@@ -85,7 +85,7 @@ Public Class wndSeikyuDialog
         Type = 1
         IsSeikyuNoSt = 0
         IsSeikyuNoEd = 9999999
-        DspOrder = 0
+        DspOrder = ENM_SHORI_KBN.HacchuNo
 
     End Sub
 
@@ -295,7 +295,7 @@ Public Class wndSeikyuDialog
             Me.Title = "請求書一覧"
 
             ' Type 0 lists 請求区分 0. Every other value, including the constructor's 1, lists 請求区分 1.
-            Select Case Me._Type
+            Select Case Me.Type
                 Case 0
                     strSql = "SELECT "
                     ' DISTINCT covers all seven columns, so one invoice number can produce several
@@ -308,16 +308,16 @@ Public Class wndSeikyuDialog
                     strSql += ", 発注者コード"
                     strSql += ", 業者コード"
                     strSql += " FROM KF86"                                                                  '請求情報テーブル
-                    strSql += String.Format(" WHERE 請求書No BETWEEN {0} AND {1}", Me._IsSeikyuNoSt, Me._IsSeikyuNoEd)
+                    strSql += String.Format(" WHERE 請求書No BETWEEN {0} AND {1}", Me.IsSeikyuNoSt, Me.IsSeikyuNoEd)
                     strSql += "  AND 請求区分 = 0 "
 
                     '一覧の表示順を設定
-                    Select Case Me._DspOrder
-                        Case 1      '工事コード順
+                    Select Case Me.DspOrder
+                        Case ENM_SHORI_KBN.KojiCd      '工事コード順
                             strSql += " ORDER BY 工事コード, 請求書No, 発注者コード"
                         ' With Type 0, order 2 sorts by 発注者コード. Only the other branch sorts by
                         ' 業者コード.
-                        Case 2      '発注者コード順
+                        Case ENM_SHORI_KBN.Gyosha      '発注者コード順
                             strSql += " ORDER BY 発注者コード, 工事コード, 請求書No"
                         Case Else   '請求書No順
                             strSql += " ORDER BY 請求書No, 工事コード, 発注者コード"
@@ -334,14 +334,14 @@ Public Class wndSeikyuDialog
                     strSql += ", 発注者コード"
                     strSql += ", 業者コード"
                     strSql += " FROM KF86"                                                                  '請求情報テーブル
-                    strSql += String.Format(" WHERE 請求書No BETWEEN {0} AND {1}", Me._IsSeikyuNoSt, Me._IsSeikyuNoEd)
+                    strSql += String.Format(" WHERE 請求書No BETWEEN {0} AND {1}", Me.IsSeikyuNoSt, Me.IsSeikyuNoEd)
                     strSql += "  AND 請求区分 = 1 "
 
                     '一覧の表示順を設定
-                    Select Case Me._DspOrder
-                        Case 1      '工事コード順
+                    Select Case Me.DspOrder
+                        Case ENM_SHORI_KBN.KojiCd      '工事コード順
                             strSql += " ORDER BY 工事コード, 請求書No, 業者コード"
-                        Case 2      '業者コード順
+                        Case ENM_SHORI_KBN.Gyosha      '業者コード順
                             strSql += " ORDER BY 業者コード, 工事コード, 請求書No"
                         Case Else   '請求書No順
                             strSql += " ORDER BY 請求書No, 工事コード, 業者コード"
