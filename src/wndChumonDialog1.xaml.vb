@@ -291,7 +291,6 @@ Partial Public Class wndChumonDialog1
     Private Sub SetDataSource()
         Try
             Dim strSQL As String = String.Empty
-            Dim strWhere As String = String.Empty
             Dim CnCom As New COMLIBRARY.DataConnection(ELREZOConnectionInfo.ConnectionStringKei)
 
             Me.Title = "注文書一覧"

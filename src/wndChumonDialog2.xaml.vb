@@ -276,7 +276,6 @@ Partial Public Class wndChumonDialog2
         Try
 
             Dim _strSQL As String = String.Empty
-            Dim _strFROM As String = String.Empty
             Dim _dataCOM As New DataConnection(ELREZOConnectionInfo.ConnectionStringKei)
             Dim _dtbData As DataTable
 

@@ -222,7 +222,6 @@ Partial Public Class wndChumonDialog3
         Try
 
             Dim SqlString As String = String.Empty  '実行用SQL
-            Dim Where As String = String.Empty      'Where句
             Dim DB As New DataConnection(CKRConnectionInfo.ConnectionStringKei)
 
             Me.Title = "注文書一覧"

@@ -184,7 +184,6 @@ Partial Public Class wndDataKbnDialog
         Try
 
             Dim strSQL As String = String.Empty
-            Dim strWhere As String = String.Empty
 
             Dim conDB As New COMLIBRARY.DataConnection(ELREZOConnectionInfo.ConnectionStringKei)
             Me.Title = "システム区分一覧"

@@ -237,7 +237,6 @@ Partial Public Class wndGinkoDialog
     Private Sub SetDataSource()
         Try
             Dim sSql As String = String.Empty
-            Dim sErrMsg As String = String.Empty
 
             ' This list reads from ConnectionStringKyu, while the work-type dialog uses
             ' ConnectionStringKei.

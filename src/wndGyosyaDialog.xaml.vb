@@ -215,7 +215,6 @@ Partial Public Class wndGyosyaDialog
     Private Sub SetDataSource()
         Try
             Dim strSql As String = String.Empty
-            Dim strWhere As String = String.Empty
             Dim cnData As New DataConnection(CKRBASELIBRARY.ELREZOConnectionInfo.ConnectionStringKei)
 
             Me.Title = "業者一覧"

@@ -204,7 +204,6 @@ Partial Public Class wndGyosyuDialog
         Try
 
             Dim strSql As String = String.Empty
-            Dim strRenban As String = String.Empty
 
             Dim objConnection As New COMLIBRARY.DataConnection(ELREZOConnectionInfo.ConnectionStringKei)
 

@@ -181,7 +181,6 @@ Partial Public Class wndHaccyusyaDialog
         Try
 
             Dim strSql As String = String.Empty
-            Dim strRenban As String = String.Empty
 
             Dim objConnection As New COMLIBRARY.DataConnection(ELREZOConnectionInfo.ConnectionStringKei)
 

@@ -454,7 +454,6 @@ Partial Public Class wndHinmeiDialog
     Private Sub SetDataSource()
         Try
             Dim strSelectSQL As String = String.Empty
-            Dim strWhereSQL As String = String.Empty
 
             Dim com As New COMLIBRARY.DataConnection(CKRBASELIBRARY.ELREZOConnectionInfo.ConnectionStringCom)
 

@@ -199,8 +199,6 @@ Partial Public Class wndJigyoDialog
 
         Try
             Dim strSelect As String = String.Empty
-            Dim strFrom As String = String.Empty
-            Dim strWhere As String = String.Empty
 
             Dim objCKDB As New DataConnection(ELREZOConnectionInfo.ConnectionStringKei)
 

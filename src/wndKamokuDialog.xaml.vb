@@ -296,7 +296,6 @@ Partial Public Class wndKamokuDialog
         Try
             ' Only numeric values are spliced into the SQL text.
             Dim strSql As String = String.Empty '提示ＳＱＬ 
-            Dim strKojiSql As String = String.Empty
             Dim dbKNM As New COMLIBRARY.DataConnection(CKRBASELIBRARY.ELREZOConnectionInfo.ConnectionStringKei)
 
             Dim dt As DataTable

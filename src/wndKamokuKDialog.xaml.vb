@@ -337,7 +337,6 @@ Partial Public Class wndKamokuKDialog
     Private Sub SetDataSource()
         Try
             Dim strSql As String = String.Empty
-            Dim strSqlKf04 As String = String.Empty
             'DB接続用オブジェクト
             Dim db As COMLIBRARY.DataConnection
             'データ格納用テーブル

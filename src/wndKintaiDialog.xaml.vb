@@ -287,7 +287,6 @@ Public Class wndKintaiDialog
         Try
 
             Dim strSelect As String = String.Empty
-            Dim strWhere As String = String.Empty
 
             Dim con As New DataConnection(ELREZOConnectionInfo.ConnectionStringKyu)
 

@@ -192,7 +192,6 @@ Partial Public Class wndKojiDialog
 
             'SQL文の作成
             Dim strSQL As String = String.Empty
-            Dim strWhereString As String = String.Empty
 
             Dim controlComDB As New COMLIBRARY.DataConnection(ELREZOConnectionInfo.ConnectionStringCom)
 

@@ -253,7 +253,6 @@ Partial Public Class wndKojiDialogKansei
     Private Sub SetDataSource()
         Try
             Dim sql As New System.Text.StringBuilder()
-            Dim strWhere As String = String.Empty
 
             Dim cn As New DataConnection(CKRBASELIBRARY.CKRConnectionInfo.ConnectionStringCom)
 

@@ -238,7 +238,6 @@ Partial Public Class wndKojiDialogMisei
     ''' </summary>
     Private Sub SetDataSource()
         Dim sb As New System.Text.StringBuilder
-        Dim strSql As String = String.Empty
         Dim cnDB As COMLIBRARY.DataConnection
         Dim dtKoujiList As System.Data.DataTable
         Dim dt As System.Data.DataTable

@@ -210,7 +210,6 @@ Partial Public Class wndKojiDialogMiseiKimatsu
         Try
 
             Dim sbl_sql As New StringBuilder
-            Dim strWhere As String = String.Empty
             '共通データベース接続クラスのインスタンス化
             Dim oraDb As New COMLIBRARY.DataConnection(CKRConnectionInfo.ConnectionStringCom)
 

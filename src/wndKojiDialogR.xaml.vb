@@ -215,7 +215,6 @@ Partial Public Class wndKojiDialogR
         Try
             'レコードセット
             Dim strSqlCommand As String = String.Empty
-            Dim strWhere As String = String.Empty
             Dim cmcKoji As New DataConnection(ELREZOConnectionInfo.ConnectionStringCom)
             Dim dtbData As DataTable
 

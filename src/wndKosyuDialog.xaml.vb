@@ -224,7 +224,6 @@ Partial Public Class wndKosyuDialog
     Private Sub SetDataSource()
         Try
             Dim sqlstr As String = String.Empty
-            Dim sqlstr2 As String = String.Empty
 
             Me.Title = "工種一覧"
             ' _Type picks both the query and the width. Type 0 also hides code 0. Any other value

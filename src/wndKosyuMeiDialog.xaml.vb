@@ -218,7 +218,6 @@ Partial Public Class wndKosyuMeiDialog
     Private Sub SetDataSource()
         Try
             Dim sSql As String = String.Empty
-            Dim sErrMsg As String = String.Empty
 
             ' This list reads from ConnectionStringKei, while the bank dialog uses
             ' ConnectionStringKyu.

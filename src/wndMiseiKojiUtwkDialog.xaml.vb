@@ -223,7 +223,6 @@ Partial Public Class wndMiseiKojiUtwkDialog
         Try
             Dim strSQL As String = String.Empty     ' SQL文
             Dim dtReader As DataTable               ' データテーブル
-            Dim cnConnection As String = String.Empty    ' コネクション
 
             'データベース接続
             Dim dcConnection As DataConnection = New DataConnection(ConnectionStringKei)

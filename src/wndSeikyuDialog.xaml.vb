@@ -289,7 +289,6 @@ Public Class wndSeikyuDialog
 
         Try
             Dim strSql As String = String.Empty
-            Dim w_strSrt As String = String.Empty
 
             Dim cDB As New DataConnection(CKRBASELIBRARY.CKRConnectionInfo.ConnectionStringKei)
             Me.Title = "請求書一覧"

@@ -181,7 +181,6 @@ Partial Public Class wndShisanKmkDialog
         Try
 
             Dim strSQL As String = String.Empty
-            Dim strWhere As String = String.Empty
 
             Dim conDB As New COMLIBRARY.DataConnection(ELREZOConnectionInfo.ConnectionStringJuk)
             Me.Title = "資産科目一覧"

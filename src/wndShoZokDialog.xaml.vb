@@ -227,7 +227,6 @@ Public Class wndShoZokDialog
         Try
 
             Dim strSQL As String = String.Empty
-            Dim strTeigi As String = String.Empty
 
             'データ接続設定
             Dim dbseDesign As DataConnection = New DataConnection(ELREZOConnectionInfo.ConnectionStringKyu)

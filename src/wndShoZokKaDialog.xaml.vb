@@ -291,7 +291,6 @@ Public Class wndShoZokKaDialog
 
         Try '--/ 例外処理開始 /--'
             Dim strSQLCmd As String = String.Empty      'ＳＱＬコマンドバッファ
-            Dim strMsg As String = String.Empty             'メッセージ
 
             Dim ssData As New DataConnection(CKRBASELIBRARY.ELREZOConnectionInfo.ConnectionStringKyu)    'データ通信クラス
 

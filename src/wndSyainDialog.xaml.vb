@@ -386,7 +386,6 @@ Partial Public Class wndSyainDialog : Inherits ComDialog
 
             ' SQLを生成する
             Dim strSql As String = String.Empty
-            Dim strOuter As String = String.Empty
 
             ' NEW DataConnectionを生成する
             Dim Con As New DataConnection(ELREZOConnectionInfo.ConnectionStringKyu)

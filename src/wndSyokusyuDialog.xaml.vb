@@ -190,7 +190,6 @@ Partial Public Class wndSyokusyuDialog
     Private Sub SetDataSource()
         Try
             Dim sqlStr As String = String.Empty
-            Dim sqlfrom As String = String.Empty
 
             Dim dcon As DataConnection = New DataConnection(ConnectionStringCom)
 

@@ -191,7 +191,6 @@ Partial Public Class wndTantoDialog
     Private Sub SetDataSource()
         Try
             Dim sqlStr As String = String.Empty
-            Dim sqlfrom As String = String.Empty
 
             Dim dcon As DataConnection = New DataConnection(ConnectionStringKei)
 

@@ -243,7 +243,6 @@ Partial Public Class wndTekiyoDialog
         Try
             'SQL文
             Dim strSQL As String = String.Empty
-            Dim strWhere As String = String.Empty
             '共通クラス
             Dim dConnect As New DataConnection(ELREZOConnectionInfo.ConnectionStringCom)
 

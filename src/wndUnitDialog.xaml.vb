@@ -169,7 +169,6 @@ Partial Public Class wndUnitDialog
         Try
             '変数定義
             Dim strSQL As String = String.Empty
-            Dim strWhere As String = String.Empty
             Dim cdtKenkyusyu As COMLIBRARY.DataConnection
             Dim dtbKenkyusyu As DataTable
 

@@ -216,7 +216,6 @@ Partial Public Class wndHojoDialog
     Private Sub SetDataSource()
         Try
             Dim strSql As String = System.String.Empty
-            Dim strTable As String = System.String.Empty
 
             '//コードベースミドル
             Dim cd = New DataConnection(ConnectionStringKei)

@@ -191,7 +191,6 @@ Partial Public Class wndJukiDialog
     Private Sub SetDataSource()
         Try
             Dim strSql As String = System.String.Empty
-            Dim strTable As String = System.String.Empty
 
             '//コードベースミドル
             Dim cd = New DataConnection(ConnectionStringJuk)
