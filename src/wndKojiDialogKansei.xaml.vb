@@ -312,57 +312,57 @@ Partial Public Class wndKojiDialogKansei
 
 
             Dim dt As DataTable = cn.GetDataTable(sql.ToString)
-            Dim dt_Layout As DataTable = MakeDataRayout()
+            Dim dt_Layout As DataTable = MakeDataLayout()
 
             ' Each row is kept only if contFlg stays False after the transfer-month check, the
             ' KojDecision check and the registration-month check.
             For Each rowWork As DataRow In dt.Rows
 
-                Dim lstShiwakeNum As New List(Of Integer)
+                Dim lstMiseiFurikae As New List(Of Integer)
                 Dim contFlg As Boolean = False
                 ' This local hides the lKojiCd property inside the loop.
                 Dim lKojiCd As Integer = CkrFunc.CnvCInt(rowWork("工事コード"), 0)
                 Dim toutaInputMonthNum As Integer = CkrFunc.CnvCInt(rowWork("登録月数"), 0)
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日1ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日2ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日3ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日4ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日5ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日6ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日7ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日8ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日9ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日10ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日11ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日12ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日決算"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日翌期1ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日翌期2ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日翌期3ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日翌期4ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日翌期5ヶ月目"), 0))
-                lstShiwakeNum.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日翌期6ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日1ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日2ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日3ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日4ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日5ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日6ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日7ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日8ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日9ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日10ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日11ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日12ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日決算"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日翌期1ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日翌期2ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日翌期3ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日翌期4ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日翌期5ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(rowWork("未成工事支出金振替日翌期6ヶ月目"), 0))
 
-                Dim lstShiwakeNumCole As New List(Of Integer)
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日1ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日2ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日3ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日4ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日5ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日6ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日7ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日8ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日9ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日10ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日11ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日12ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日決算"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日翌期1ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日翌期2ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日翌期3ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日翌期4ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日翌期5ヶ月目"), 0))
-                lstShiwakeNumCole.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日翌期6ヶ月目"), 0))
+                Dim lstKanseiFurikae As New List(Of Integer)
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日1ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日2ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日3ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日4ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日5ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日6ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日7ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日8ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日9ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日10ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日11ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日12ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日決算"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日翌期1ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日翌期2ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日翌期3ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日翌期4ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日翌期5ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(rowWork("完成工事未成振替日翌期6ヶ月目"), 0))
 
                 If IsEditMode = ENM_EDIT_MODE.Add Then
 
@@ -371,7 +371,7 @@ Partial Public Class wndKojiDialogKansei
                     ' -1, throws, and the outer Catch leaves the grid empty. For example,
                     ' IsShoriMonth = 3 checks indexes 2 to 18 of both lists.
                     For iCnt As Integer = IsShoriMonth To 19
-                        If lstShiwakeNum(iCnt - 1) <> 0 Then
+                        If lstMiseiFurikae(iCnt - 1) <> 0 Then
                             contFlg = True
                             Exit For
                         End If
@@ -379,12 +379,12 @@ Partial Public Class wndKojiDialogKansei
                         ' For the first month only a positive completion value excludes the job.
                         ' In every later month any nonzero value, negative included, excludes it.
                         If iCnt = 1 Then
-                            If lstShiwakeNumCole(iCnt - 1) > 0 Then
+                            If lstKanseiFurikae(iCnt - 1) > 0 Then
                                 contFlg = True
                                 Exit For
                             End If
                         Else
-                            If lstShiwakeNumCole(iCnt - 1) <> 0 Then
+                            If lstKanseiFurikae(iCnt - 1) <> 0 Then
                                 contFlg = True
                                 Exit For
                             End If
@@ -395,18 +395,18 @@ Partial Public Class wndKojiDialogKansei
                     ' itself does not exclude the job and only later months do. IsShoriMonth = 0
                     ' is allowed here because the loop then starts at 1.
                     For iCnt As Integer = IsShoriMonth + 1 To 19
-                        If lstShiwakeNum(iCnt - 1) <> 0 Then
+                        If lstMiseiFurikae(iCnt - 1) <> 0 Then
                             contFlg = True
                             Exit For
                         End If
 
                         If iCnt = 1 Then
-                            If lstShiwakeNumCole(iCnt - 1) > 0 Then
+                            If lstKanseiFurikae(iCnt - 1) > 0 Then
                                 contFlg = True
                                 Exit For
                             End If
                         Else
-                            If lstShiwakeNumCole(iCnt - 1) <> 0 Then
+                            If lstKanseiFurikae(iCnt - 1) <> 0 Then
                                 contFlg = True
                                 Exit For
                             End If
@@ -418,7 +418,7 @@ Partial Public Class wndKojiDialogKansei
                 ' registration month, which saves a call per row. The job is excluded when the
                 ' result equals KRS_ZENKIKOJI.
                 If contFlg = False AndAlso toutaInputMonthNum = 0 Then
-                    contFlg = If(CkrCmnFunc.KojDecision(0, lKojiCd) = CkrCmn.KrsEnm.KRS_ZENKIKOJI, True, False)
+                    contFlg = (CkrCmnFunc.KojDecision(0, lKojiCd) = CkrCmn.KrsEnm.KRS_ZENKIKOJI)
                 End If
 
                 ' A job registered after the processing month is always excluded. For example,
@@ -455,7 +455,7 @@ Partial Public Class wndKojiDialogKansei
     ''' The code column is a Long with default 0, so its ToString matches the string form that _Code
     ''' uses.
     ''' </summary>
-    Private Function MakeDataRayout() As DataTable
+    Private Function MakeDataLayout() As DataTable
 
         Dim dt As New DataTable
         '表示用のコンテンツをDataTable定義する

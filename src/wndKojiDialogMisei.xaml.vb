@@ -242,8 +242,8 @@ Partial Public Class wndKojiDialogMisei
         Dim dtKoujiList As System.Data.DataTable
         Dim dt As System.Data.DataTable
         Dim lKoujiCd As Integer
-        Dim lstPayableDay As List(Of Integer)
-        Dim lstTokureiDay As List(Of Integer)
+        Dim lstMiseiFurikae As List(Of Integer)
+        Dim lstKanseiFurikae As List(Of Integer)
         Dim intRegMonthCount As Integer
         Dim blnShoriFlg As Boolean
         Dim rowData As System.Data.DataRow
@@ -306,13 +306,13 @@ Partial Public Class wndKojiDialogMisei
             End With
 
             dtKoujiList = cnDB.GetDataTable(sb.ToString)
-            dt = MakeDataRayout()
+            dt = MakeDataLayout()
 
             For Each rowKoujiList As System.Data.DataRow In dtKoujiList.Rows
 
                 ' Both lists hold 19 slots in a fixed order: months 1 to 12, then 決算 as slot 13,
                 ' then 翌期1 to 6 as slots 14 to 19. The checks below read slot n at index n - 1.
-                lstPayableDay = New List(Of Integer)
+                lstMiseiFurikae = New List(Of Integer)
                 blnShoriFlg = False
 
                 '工事コード
@@ -320,48 +320,48 @@ Partial Public Class wndKojiDialogMisei
                 intRegMonthCount = ElrezoFunc.CnvCInt(rowKoujiList("登録月数"))
 
                 ' 最後の振替日が入っているフラグリストに日付を入れる
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日1ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日2ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日3ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日4ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日5ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日6ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日7ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日8ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日9ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日10ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日11ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日12ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日決算")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日翌期1ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日翌期2ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日翌期3ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日翌期4ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日翌期5ヶ月目")))
-                lstPayableDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日翌期6ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日1ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日2ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日3ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日4ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日5ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日6ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日7ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日8ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日9ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日10ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日11ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日12ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日決算")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日翌期1ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日翌期2ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日翌期3ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日翌期4ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日翌期5ヶ月目")))
+                lstMiseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("未成工事支出金振替日翌期6ヶ月目")))
 
-                lstTokureiDay = New List(Of Integer)
+                lstKanseiFurikae = New List(Of Integer)
 
                 ' 最後の振替日が入っているフラグリストに日付を入れる（完成工事振替日）
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日1ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日2ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日3ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日4ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日5ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日6ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日7ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日8ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日9ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日10ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日11ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日12ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日決算")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日翌期1ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日翌期2ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日翌期3ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日翌期4ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日翌期5ヶ月目")))
-                lstTokureiDay.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日翌期6ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日1ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日2ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日3ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日4ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日5ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日6ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日7ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日8ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日9ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日10ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日11ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日12ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日決算")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日翌期1ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日翌期2ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日翌期3ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日翌期4ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日翌期5ヶ月目")))
+                lstKanseiFurikae.Add(ElrezoFunc.CnvCInt(rowKoujiList("完成工事未成振替日翌期6ヶ月目")))
 
                 '締処理が適切か（締月以降に連続して振替が行われていること）
                 '未計上）
@@ -374,7 +374,7 @@ Partial Public Class wndKojiDialogMisei
                     For cntLoop As Integer = IsShoriMonth To 19
 
                         ' 月毎の振替日付チェック
-                        If lstPayableDay(cntLoop - 1) <> 0 Then
+                        If lstMiseiFurikae(cntLoop - 1) <> 0 Then
                             ' Any transfer date from the processing month onward means the cost is
                             ' already booked, so the project is left out. With IsShoriMonth = 3
                             ' the checked slots are 3 to 19, which are indices 2 to 18.
@@ -387,14 +387,14 @@ Partial Public Class wndKojiDialogMisei
                         ' ただし、当月は完成工事振替日付がある場合はその前の日付はなくてよい
                         If cntLoop <> 1 Then
                             ' From slot 2 onward, any nonzero 完成 date also excludes the project.
-                            If lstTokureiDay(cntLoop - 1) <> 0 Then
+                            If lstKanseiFurikae(cntLoop - 1) <> 0 Then
                                 blnShoriFlg = True
                                 Exit For
                             End If
                         Else
                             ' 当月は未成工事支出金振替日付がある場合でも
                             ' 完成工事振替日付がある場合はその前の日付はなくてよい
-                            If lstTokureiDay(cntLoop - 1) > 0 Then
+                            If lstKanseiFurikae(cntLoop - 1) > 0 Then
                                 ' In slot 1, only a positive 完成 date excludes the project; zero or
                                 ' a negative value is ignored.
                                 blnShoriFlg = True
@@ -408,7 +408,7 @@ Partial Public Class wndKojiDialogMisei
                     For cntLoop As Integer = IsShoriMonth + 1 To 19
 
                         ' 月毎の振替日付チェック
-                        If lstPayableDay(cntLoop - 1) <> 0 Then
+                        If lstMiseiFurikae(cntLoop - 1) <> 0 Then
                             ' Booked mode starts one slot later. A date in the processing month
                             ' itself is expected, and only a date in a later slot excludes the
                             ' project. With IsShoriMonth = 3 slots 4 to 19 are checked; with 19
@@ -419,14 +419,14 @@ Partial Public Class wndKojiDialogMisei
 
                         ' ただし、当月は完成工事振替日付がある場合はその前の日付はなくてよい
                         If cntLoop <> 1 Then
-                            If lstTokureiDay(cntLoop - 1) <> 0 Then
+                            If lstKanseiFurikae(cntLoop - 1) <> 0 Then
                                 blnShoriFlg = True
                                 Exit For
                             End If
                         Else
                             ' 当月は未成工事支出金振替日付がある場合でも
                             ' 完成工事振替日付がある場合はその前の日付はなくてよい
-                            If lstTokureiDay(cntLoop - 1) > 0 Then
+                            If lstKanseiFurikae(cntLoop - 1) > 0 Then
                                 blnShoriFlg = True
                                 Exit For
                             End If
@@ -459,7 +459,7 @@ Partial Public Class wndKojiDialogMisei
             Next
 
             Me.xdgdDialog.DataSource = dt.DefaultView
-            m_blnEnable = If(dt.Rows.Count > 0, True, False)
+            m_blnEnable = (dt.Rows.Count > 0)
 
         Catch ex As Exception
             ' After a failure here the grid gets no source and m_blnEnable stays False, so the
@@ -472,7 +472,7 @@ Partial Public Class wndKojiDialogMisei
     ''' <summary>
     ''' データテーブルレイアウト作成
     ''' </summary>
-    Private Function MakeDataRayout() As System.Data.DataTable
+    Private Function MakeDataLayout() As System.Data.DataTable
 
         Dim dt As New DataTable
 

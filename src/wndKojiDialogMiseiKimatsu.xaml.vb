@@ -211,10 +211,10 @@ Partial Public Class wndKojiDialogMiseiKimatsu
 
             Dim sbl_sql As New StringBuilder
             '共通データベース接続クラスのインスタンス化
-            Dim oraDb As New COMLIBRARY.DataConnection(CKRConnectionInfo.ConnectionStringCom)
+            Dim cnDB As New COMLIBRARY.DataConnection(CKRConnectionInfo.ConnectionStringCom)
 
             Dim dt As DataTable
-            Dim IsMakeDatatable As DataTable
+            Dim dt_Layout As DataTable
 
             ' Any value other than Add takes the booked-jobs path, both here and in the query
             ' below.
@@ -273,59 +273,59 @@ Partial Public Class wndKojiDialogMiseiKimatsu
                 End If
             End With
 
-            dt = oraDb.GetDataTable(sbl_sql.ToString)
-            IsMakeDatatable = MakeDataRayout()
+            dt = cnDB.GetDataTable(sbl_sql.ToString)
+            dt_Layout = MakeDataLayout()
 
             For Each row As DataRow In dt.Rows
 
-                Dim KiboLis As New List(Of Integer)
+                Dim lstMiseiFurikae As New List(Of Integer)
                 Dim IsDel As Boolean = False
                 Dim LKojiCD As Integer = CkrFunc.CnvCInt(row("工事コード"), 0)
                 Dim LMonth As Integer = CkrFunc.CnvCInt(row("登録月数"), 0)
 
 
                 '計上済みかどうか判定
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日1ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日2ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日3ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日4ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日5ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日6ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日7ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日8ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日9ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日10ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日11ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日12ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日決算"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日翌期1ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日翌期2ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日翌期3ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日翌期4ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日翌期5ヶ月目"), 0))
-                KiboLis.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日翌期6ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日1ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日2ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日3ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日4ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日5ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日6ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日7ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日8ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日9ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日10ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日11ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日12ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日決算"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日翌期1ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日翌期2ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日翌期3ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日翌期4ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日翌期5ヶ月目"), 0))
+                lstMiseiFurikae.Add(CkrFunc.CnvCInt(row("未成工事支出金振替日翌期6ヶ月目"), 0))
 
 
-                Dim MibaraiLis As New List(Of Integer)
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日1ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日2ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日3ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日4ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日5ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日6ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日7ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日8ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日9ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日10ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日11ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日12ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日決算"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日翌期1ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日翌期2ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日翌期3ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日翌期4ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日翌期5ヶ月目"), 0))
-                MibaraiLis.Add(CkrFunc.CnvCInt(row("完成工事未成振替日翌期6ヶ月目"), 0))
+                Dim lstKanseiFurikae As New List(Of Integer)
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日1ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日2ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日3ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日4ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日5ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日6ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日7ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日8ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日9ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日10ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日11ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日12ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日決算"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日翌期1ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日翌期2ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日翌期3ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日翌期4ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日翌期5ヶ月目"), 0))
+                lstKanseiFurikae.Add(CkrFunc.CnvCInt(row("完成工事未成振替日翌期6ヶ月目"), 0))
 
                 If IsEditMode = ENM_EDIT_MODE.Add Then
 
@@ -337,11 +337,11 @@ Partial Public Class wndKojiDialogMiseiKimatsu
                         ' In Add mode a job is left out if either transfer list holds any non-zero
                         ' value from the processing month onward. For example, with IsShoriMonth
                         ' 4, indices 3 to 18 are checked.
-                        If KiboLis(i - 1) <> 0 Then
+                        If lstMiseiFurikae(i - 1) <> 0 Then
                             IsDel = True
                             Exit For
                         End If
-                        If MibaraiLis(i - 1) <> 0 Then
+                        If lstKanseiFurikae(i - 1) <> 0 Then
                             IsDel = True
                             Exit For
                         End If
@@ -352,13 +352,13 @@ Partial Public Class wndKojiDialogMiseiKimatsu
                         ' 11, month 14 checks 11-12, and month 15 checks 11-13.
                         Select Case Me.IsShoriMonth
                             Case 13
-                                If MibaraiLis(11) < 0 Then
+                                If lstKanseiFurikae(11) < 0 Then
 
                                     IsDel = True
                                 End If
                             Case 14
                                 For i As Integer = 11 To 12
-                                    If MibaraiLis(i) < 0 Then
+                                    If lstKanseiFurikae(i) < 0 Then
 
                                         IsDel = True
                                         Exit For
@@ -366,7 +366,7 @@ Partial Public Class wndKojiDialogMiseiKimatsu
                                 Next
                             Case 15
                                 For i As Integer = 11 To 13
-                                    If MibaraiLis(i) < 0 Then
+                                    If lstKanseiFurikae(i) < 0 Then
 
                                         IsDel = True
                                         Exit For
@@ -382,13 +382,13 @@ Partial Public Class wndKojiDialogMiseiKimatsu
                         ' Index 15 (next period month 3) excludes only on a positive value; a
                         ' negative value there still lets the job through.
                         If i = 16 Then
-                            If KiboLis(i - 1) > 0 Then
+                            If lstMiseiFurikae(i - 1) > 0 Then
 
                                 IsDel = True
                                 Exit For
                             End If
                         Else
-                            If KiboLis(i - 1) <> 0 Then
+                            If lstMiseiFurikae(i - 1) <> 0 Then
                                 IsDel = True
                                 Exit For
                             End If
@@ -411,22 +411,22 @@ Partial Public Class wndKojiDialogMiseiKimatsu
                 End If
 
                 If IsDel = False Then
-                    Dim r As DataRow = IsMakeDatatable.NewRow
+                    Dim r As DataRow = dt_Layout.NewRow
                     r("コード") = row("工事コード")
                     r("工事名") = row("工事名")
                     r("略名称") = row("略名称")
                     r("発注者名") = row("発注者名")
-                    IsMakeDatatable.Rows.Add(r)
+                    dt_Layout.Rows.Add(r)
                 End If
 
             Next
 
             ' The view is bound rather than the table, so the grid shows the rows in the order
             ' they were added.
-            xdgdDialog.DataSource = IsMakeDatatable.DefaultView
+            xdgdDialog.DataSource = dt_Layout.DefaultView
 
             '件数の確認
-            m_blnEnable = IsMakeDatatable.Rows.Count > 0
+            m_blnEnable = dt_Layout.Rows.Count > 0
         Catch ex As Exception
             CkrMessage.ShowErrorMessage(ex, "")
         End Try
@@ -435,8 +435,8 @@ Partial Public Class wndKojiDialogMiseiKimatsu
     ''' Builds the grid's columns, which AutoGenerateFields turns into the four displayed fields.
     ''' GetCellValue reads them back by these exact names.
     ''' </summary>
-    Private Function MakeDataRayout() As DataTable
-        Dim IsDt As New DataTable
+    Private Function MakeDataLayout() As DataTable
+        Dim dt As New DataTable
 
         Dim AddColumnLong = Sub(p_ColumnName As String)
                                 Dim col As New DataColumn
@@ -444,7 +444,7 @@ Partial Public Class wndKojiDialogMiseiKimatsu
                                 col.Caption = p_ColumnName
                                 col.ColumnName = p_ColumnName
                                 col.DefaultValue = 0
-                                IsDt.Columns.Add(col)
+                                dt.Columns.Add(col)
                             End Sub
         Dim AddColumnString = Sub(p_ColumnName As String)
                                   Dim col As New DataColumn
@@ -455,7 +455,7 @@ Partial Public Class wndKojiDialogMiseiKimatsu
                                   ' Assigning a value longer than 1000 characters throws.
                                   ' SetDataSource catches this, and the grid is left unbound.
                                   col.MaxLength = 1000
-                                  IsDt.Columns.Add(col)
+                                  dt.Columns.Add(col)
                               End Sub
 
         AddColumnLong("コード")
@@ -464,7 +464,7 @@ Partial Public Class wndKojiDialogMiseiKimatsu
         AddColumnString("発注者名")
 
 
-        Return IsDt
+        Return dt
     End Function
 
     ''' <summary>
