@@ -233,7 +233,7 @@ Public Class wndCompGinkoDialog
             Dim strSQL As String = String.Empty
 
             'データ接続設定
-            Dim dbseDesign As DataConnection = New DataConnection(ELREZOConnectionInfo.ConnectionStringKyu)
+            Dim cn As DataConnection = New DataConnection(ELREZOConnectionInfo.ConnectionStringKyu)
 
             '画面タイトル設定
             Me.Title = "払出銀行一覧"
@@ -264,7 +264,7 @@ Public Class wndCompGinkoDialog
             strSQL += " ORDER BY 会社銀行コード"
 
             '抽出データの設定
-            Dim tblSelText As DataTable = dbseDesign.GetDataTable(strSQL)
+            Dim tblSelText As DataTable = cn.GetDataTable(strSQL)
 
             ' The grid generates its columns from this view, so the aliases コード and 名称 are the
             ' field names the cell lookups depend on.

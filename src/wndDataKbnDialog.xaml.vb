@@ -151,7 +151,7 @@ Partial Public Class wndDataKbnDialog
         ' Code 0 is never searched for, so a real code of 0 cannot be preselected.
         If Not _Code.Equals("0") Then
             '他行編集不可を活かすためFalse設定
-            Dim lowl As Boolean = False
+            Dim blnFind As Boolean = False
             For i As Integer = 0 To xdgdDialog.Records.Count - 1
                 Dim recCopy As DataRecord = CType(xdgdDialog.Records(i), DataRecord)
                 ' Matching is by text. For example, sDataKbn = 15 matches a cell whose value reads
@@ -163,12 +163,12 @@ Partial Public Class wndDataKbnDialog
                     ' top of the view, not at the bottom edge.
                     xdgdDialog.BringRecordIntoView(xdgdDialog.Records(xdgdDialog.Records.Count - 1))
                     xdgdDialog.BringRecordIntoView(xdgdDialog.ActiveRecord)
-                    lowl = True
+                    blnFind = True
                     Exit For
                 End If
             Next
             ' A code not in the list falls back to the first row, the same as the "0" case.
-            If lowl = False Then
+            If blnFind = False Then
                 xdgdDialog.ExecuteCommand(DataPresenter.DataPresenterCommands.RecordFirstDisplayed)
             End If
         Else

@@ -229,7 +229,7 @@ Public Class wndShoZokDialog
             Dim strSQL As String = String.Empty
 
             'データ接続設定
-            Dim dbseDesign As DataConnection = New DataConnection(ELREZOConnectionInfo.ConnectionStringKyu)
+            Dim cn As DataConnection = New DataConnection(ELREZOConnectionInfo.ConnectionStringKyu)
 
             '画面タイトル設定
             Me.Title = "所属一覧"
@@ -249,7 +249,7 @@ Public Class wndShoZokDialog
             strSQL += " ORDER BY 部コード, 課コード"
 
             '抽出データの設定
-            Dim tblSelText As DataTable = dbseDesign.GetDataTable(strSQL)
+            Dim tblSelText As DataTable = cn.GetDataTable(strSQL)
             ' Columns are generated from this view, so the aliases コード and 名称 are the field names
             ' the lookups use.
             xdgdDialog.DataSource = tblSelText.DefaultView

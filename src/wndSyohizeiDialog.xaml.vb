@@ -1380,41 +1380,41 @@ Public Class wndSyohizeiDialog
 #Region " 事業区分コンボ初期表示 " ''売上以外だと起動時に0になってしまう為修正'
 
     Private Sub InitJigyoCmb()
-        Dim ColjiCmb As New ObservableCollection(Of ComboItemParts)
-        Dim MakeKbn As Integer = -1
-        Dim UpFlgRush As Integer = -1
-        Dim DspPointer As Integer = 0
+        Dim ColJigyoCmb As New ObservableCollection(Of ComboItemParts)
+        Dim iCallerIdx As Integer = -1
+        Dim iDefaultIdx As Integer = -1
+        Dim iSelectIdx As Integer = 0
 
         ' m_stKF32 is Nothing only when SetKF32DataSet failed. The combo then stays empty.
         If m_stKF32 IsNot Nothing Then
 
             For i As Integer = 0 To m_stKF32.Count - 1
-                ColjiCmb.Add(New ComboItemParts(m_stKF32(i).sCode.ToString, m_stKF32(i).pKbnName))
+                ColJigyoCmb.Add(New ComboItemParts(m_stKF32(i).sCode.ToString, m_stKF32(i).pKbnName))
 
                 ' The caller's business type wins, then the account's default, then the first
                 ' item. When codes repeat, the last match is used.
                 If m_stKF32(i).sCode.ToString.Equals(m_pstGetShozei.cJigyoKbn) Then
-                    MakeKbn = i
+                    iCallerIdx = i
 
                 End If
 
                 If m_stKF32(i).sCode.ToString.Equals(m_stKF10.cJigyoKbn) Then
-                    UpFlgRush = i     '' 標準設定を自動に追加 ''
+                    iDefaultIdx = i     '' 標準設定を自動に追加 ''
                 End If
             Next
-            xcmbJigyoKbn.ItemsSource = ColjiCmb
+            xcmbJigyoKbn.ItemsSource = ColJigyoCmb
 
-            If MakeKbn >= 0 Then
+            If iCallerIdx >= 0 Then
 
                 ''自動か手動 ''
-                DspPointer = MakeKbn
+                iSelectIdx = iCallerIdx
 
-            ElseIf UpFlgRush >= 0 Then
+            ElseIf iDefaultIdx >= 0 Then
 
-                DspPointer = UpFlgRush
+                iSelectIdx = iDefaultIdx
 
             End If
-            xcmbJigyoKbn.SelectedIndex = DspPointer
+            xcmbJigyoKbn.SelectedIndex = iSelectIdx
 
         End If
 

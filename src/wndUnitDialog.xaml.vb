@@ -169,11 +169,11 @@ Partial Public Class wndUnitDialog
         Try
             '変数定義
             Dim strSQL As String = String.Empty
-            Dim cdtKenkyusyu As COMLIBRARY.DataConnection
-            Dim dtbKenkyusyu As DataTable
+            Dim cnData As COMLIBRARY.DataConnection
+            Dim dtbTani As DataTable
 
             'コネクションオブジェクト生成
-            cdtKenkyusyu = New COMLIBRARY.DataConnection(CKRBASELIBRARY.ELREZOConnectionInfo.ConnectionStringKei)
+            cnData = New COMLIBRARY.DataConnection(CKRBASELIBRARY.ELREZOConnectionInfo.ConnectionStringKei)
 
             ' Windowタイトルセット
             Me.Title = "単位一覧"
@@ -242,13 +242,13 @@ Partial Public Class wndUnitDialog
             Dim lngID = 1
             ' String.Format replaces every {0} in all fifty branches with the same ID value.
             strSQL = String.Format(strSQL, lngID) 'KF60のIDは1のはず？
-            dtbKenkyusyu = cdtKenkyusyu.GetDataTable(strSQL)
+            dtbTani = cnData.GetDataTable(strSQL)
 
             'データソース設定
-            Me.xdgdDialog.DataSource = dtbKenkyusyu.DefaultView
+            Me.xdgdDialog.DataSource = dtbTani.DefaultView
 
             'データが存在する場合
-            m_blnEnable = dtbKenkyusyu.Rows.Count > 0
+            m_blnEnable = dtbTani.Rows.Count > 0
 
         Catch ex As Exception
             Call CKRBASELIBRARY.ElrezoMessage.ShowErrorMessage(ex, "")
