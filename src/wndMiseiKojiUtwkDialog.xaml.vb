@@ -49,7 +49,7 @@ Partial Public Class wndMiseiKojiUtwkDialog
             Me._Code = value.ToString
         End Set
     End Property
-    Private _Code As String = CStr(0)                      ' 科目コード
+    Private _Code As String = "0"                      ' 科目コード
     Public ReadOnly Property pKmkNm As String = String.Empty              ' 科目名称
     Public ReadOnly Property sNaiKmkCd As Integer = 0                     ' 内部科目コード
     Public ReadOnly Property pShortNm As String = String.Empty            ' 略名称

@@ -1359,7 +1359,7 @@ Public Class wndSyohizeiDialog
 
             ' 課税区分が入力されている時
 
-            If m_pstGetShozei.cTrKbn.Equals(CStr(2)) And m_sKazeiKbn >= 10 And m_sKazeiKbn <= 19 And m_stKF30.cSinkoku.Equals(CStr(2)) Then
+            If m_pstGetShozei.cTrKbn.Equals("2") And m_sKazeiKbn >= 10 And m_sKazeiKbn <= 19 And m_stKF30.cSinkoku.Equals("2") Then
                 ' The business type can be chosen only for sales codes 10 to 19 when KF30's
                 ' cSinkoku is "2". The list emptied while no code was entered is filled again.
                 If xcmbJigyoKbn.ItemsSource Is Nothing Then InitJigyoCmb()
@@ -1601,16 +1601,16 @@ Public Class wndSyohizeiDialog
 
         Select Case CInt(m_stKF10.cSzToriKbn)
             Case 1      ' 仕入
-                ColToriCmb.Add(New ComboItemParts(CStr(1), "仕入"))
+                ColToriCmb.Add(New ComboItemParts("1", "仕入"))
                 m_pstGetShozei.cTrKbn = 1
                 i = 0
             Case 2      ' 売上
-                ColToriCmb.Add(New ComboItemParts(CStr(2), "売上"))
+                ColToriCmb.Add(New ComboItemParts("2", "売上"))
                 m_pstGetShozei.cTrKbn = 2
                 i = 0
             ' Trade kind 8 locks every tax input for this account.
             Case 8      ' 対象外
-                ColToriCmb.Add(New ComboItemParts(CStr(8), "対象外"))
+                ColToriCmb.Add(New ComboItemParts("8", "対象外"))
                 m_pstGetShozei.cTrKbn = 8
 
                 ' グレー表示
@@ -1619,10 +1619,10 @@ Public Class wndSyohizeiDialog
             ' Kind 9 offers both purchase and sales. The caller's "2" is kept, and anything else
             ' is forced to "1".
             Case 9      ' 仕入/売上
-                ColToriCmb.Add(New ComboItemParts(CStr(1), "仕入"))
-                ColToriCmb.Add(New ComboItemParts(CStr(2), "売上"))
+                ColToriCmb.Add(New ComboItemParts("1", "仕入"))
+                ColToriCmb.Add(New ComboItemParts("2", "売上"))
 
-                If m_pstGetShozei.cTrKbn.Equals(CStr(2)) Then
+                If m_pstGetShozei.cTrKbn.Equals("2") Then
                     i = 1
                 Else
                     m_pstGetShozei.cTrKbn = 1
@@ -1686,7 +1686,7 @@ Public Class wndSyohizeiDialog
                     lWork = m_stKF30.s2Zei1Zeirt
                 End If
 
-                ColZeiCmb.Add(New ComboItemParts(CStr(1), ConvLongDec(lWork, 1) & "%"))
+                ColZeiCmb.Add(New ComboItemParts("1", ConvLongDec(lWork, 1) & "%"))
                 m_pstGetShozei.cRitsuKbn = 1
                 ''消費税の選択/変更対象追加の為1へ修正
                 i = 0
@@ -1701,7 +1701,7 @@ Public Class wndSyohizeiDialog
                     lWork = m_stKF30.s2Zei2Zeirt
                 End If
 
-                ColZeiCmb.Add(New ComboItemParts(CStr(2), ConvLongDec(lWork, 1) & "%"))
+                ColZeiCmb.Add(New ComboItemParts("2", ConvLongDec(lWork, 1) & "%"))
                 m_pstGetShozei.cRitsuKbn = 2
                 ''消費税の選択/変更対象追加の為0へ修正
                 '★　消費税入力が税率を超える場合上限にする。の部分で消費税区分String型で2と比較し入力上限の場合  ★
@@ -1720,7 +1720,7 @@ Public Class wndSyohizeiDialog
                     lWork = m_stKF30.s2Zei3Zeirt
                 End If
 
-                ColZeiCmb.Add(New ComboItemParts(CStr(3), ConvLongDec(lWork, 1) & "%"))
+                ColZeiCmb.Add(New ComboItemParts("3", ConvLongDec(lWork, 1) & "%"))
                 m_pstGetShozei.cRitsuKbn = 3
                 ''消費税の選択/変更対象追加の為0へ修正
                 i = 0
@@ -1731,22 +1731,22 @@ Public Class wndSyohizeiDialog
                     m_sShohi(1) = m_stKF30.s1Zei2Zeirt
                     m_sShohi(2) = m_stKF30.s1Zei3Zeirt
                     lWork = m_stKF30.s1Zei1Zeirt
-                    ColZeiCmb.Add(New ComboItemParts(CStr(1), ConvLongDec(lWork, 1) & "%"))
+                    ColZeiCmb.Add(New ComboItemParts("1", ConvLongDec(lWork, 1) & "%"))
                     lWork = m_stKF30.s1Zei2Zeirt
-                    ColZeiCmb.Add(New ComboItemParts(CStr(2), ConvLongDec(lWork, 1) & "%"))
+                    ColZeiCmb.Add(New ComboItemParts("2", ConvLongDec(lWork, 1) & "%"))
                     lWork = m_stKF30.s1Zei3Zeirt
-                    ColZeiCmb.Add(New ComboItemParts(CStr(3), ConvLongDec(lWork, 1) & "%"))
+                    ColZeiCmb.Add(New ComboItemParts("3", ConvLongDec(lWork, 1) & "%"))
                 Else
                     ' 経過措置期間外
                     m_sShohi(0) = m_stKF30.s2Zei1Zeirt
                     m_sShohi(1) = m_stKF30.s2Zei2Zeirt
                     m_sShohi(2) = m_stKF30.s2Zei3Zeirt
                     lWork = m_stKF30.s2Zei1Zeirt
-                    ColZeiCmb.Add(New ComboItemParts(CStr(1), ConvLongDec(lWork, 1) & "%"))
+                    ColZeiCmb.Add(New ComboItemParts("1", ConvLongDec(lWork, 1) & "%"))
                     lWork = m_stKF30.s2Zei2Zeirt
-                    ColZeiCmb.Add(New ComboItemParts(CStr(2), ConvLongDec(lWork, 1) & "%"))
+                    ColZeiCmb.Add(New ComboItemParts("2", ConvLongDec(lWork, 1) & "%"))
                     lWork = m_stKF30.s2Zei3Zeirt
-                    ColZeiCmb.Add(New ComboItemParts(CStr(3), ConvLongDec(lWork, 1) & "%"))
+                    ColZeiCmb.Add(New ComboItemParts("3", ConvLongDec(lWork, 1) & "%"))
                 End If
 
 
@@ -1917,7 +1917,7 @@ Public Class wndSyohizeiDialog
 
                 ' The control tables KF30 and KF02 are single records with ID 1. A missing row is
                 ' reported, and the record keeps its default values.
-                strSQL = "SELECT * FROM KF30 WHERE ID=" + CStr(1)
+                strSQL = "SELECT * FROM KF30 WHERE ID=1"
 
                 dt = dcKei.GetTableSchema(strSQL, True)
 
@@ -1953,7 +1953,7 @@ Public Class wndSyohizeiDialog
             'COMLIBRARY.DataConnection からインスタンスを取得する
             Using dcKei As COMLIBRARY.DataConnection = New COMLIBRARY.DataConnection(CKRConnectionInfo.ConnectionStringKei)
 
-                strSQL = "SELECT * FROM KF02 WHERE ID=" + CStr(1)
+                strSQL = "SELECT * FROM KF02 WHERE ID=1"
 
                 dt = dcKei.GetTableSchema(strSQL, True)
 
