@@ -231,11 +231,9 @@ Partial Public Class wndChinGinDaichoDialog
         Try
             Dim tblDataSource As DataTable
             Dim Sql As String
-            Dim DtOutput As String
 
 
             Sql = String.Empty
-            DtOutput = String.Empty
 
 
             '接続を作成

@@ -37,7 +37,7 @@ Partial Public Class wndKazeiKbnDialog
     ''' <summary>
     ''' Log lines are appended to m_Log only when this is True.
     ''' </summary>
-    Private m_TEST As Boolean = 0
+    Private m_TEST As Boolean = False
     Private m_Log As String = "C:\wndKazeiKbnDialog.log"
 
     ' //***************************
@@ -331,7 +331,6 @@ Partial Public Class wndKazeiKbnDialog
         Dim pDt As DataTable = Nothing
         Dim acsDt As DataTable = New DataTable
         Dim intDispNo As Integer = 0
-        Dim intMasIdx As Integer = 0
         Try
             Using con As DataConnection = New DataConnection(CKRConnectionInfo.ConnectionStringKei)
                 strSQL = "SELECT * FROM KF31 "
@@ -381,7 +380,6 @@ Partial Public Class wndKazeiKbnDialog
                         ' column, so the mask is stored as "1" or "0".
                         acsDt.Rows.Add(intDispNo, pTitle, CStr(pKF31.sCode) & " " & pKF31.pKbnRName, CInt(pKF31.sCode),
                                        pKF31.pKbnRName, pKF31.cHyouji, pKF31.cYusyutu, pKF31.cYunyuu, pMaskVal)
-                        intMasIdx += 1
                         ' Adds to whatever the caller's counter already holds; it is not reset
                         ' here.
                         pCnt += 1
@@ -420,9 +418,9 @@ Partial Public Class wndKazeiKbnDialog
         If (m_TEST) Then outLog(System.Reflection.MethodBase.GetCurrentMethod.Name)
         ' Grouping by 項番 before 行タイトル orders the groups by number. It also keeps same-named groups
         ' apart, such as 非課税 for codes 20–29 (2) and 80–89 (8).
-        Dim pColumn As Column = TryCast(TryCast(xdgdDialog.Columns("項番"), Column), Column)
+        Dim pColumn As Column = TryCast(xdgdDialog.Columns("項番"), Column)
         xdgdDialog.GroupBySettings.GroupByColumns.Add(pColumn)
-        Dim pColumn2 As Column = TryCast(TryCast(xdgdDialog.Columns("行タイトル"), Column), Column)
+        Dim pColumn2 As Column = TryCast(xdgdDialog.Columns("行タイトル"), Column)
         xdgdDialog.GroupBySettings.GroupByColumns.Add(pColumn2)
     End Sub
 

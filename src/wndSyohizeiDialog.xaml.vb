@@ -621,9 +621,6 @@ Public Class wndSyohizeiDialog
 #Region " 税率コンボボックス選択変更 "
 
     Private Sub xcmbZeiritsu_SelectionChanged(sender As Object, e As Infragistics.Controls.Editors.SelectionChangedEventArgs) Handles xcmbZeiritsu.SelectionChanged
-        Dim iIndex As Integer
-
-        iIndex = xcmbZeiritsu.SelectedIndex
         ' SelectedValue is Nothing when the combo has no selection, and ToString then throws.
         m_pstGetShozei.cRitsuKbn = xcmbZeiritsu.SelectedValue.ToString
 
@@ -797,14 +794,13 @@ Public Class wndSyohizeiDialog
         dlg.Owner = Me
 
         '   取引区分コンボボックスのインデックスで、対象コードを指定する
-        Dim i As Integer = xcmbTorihikiKbn.SelectedIndex
         ' This is Nothing when the combo has no selection, and CInt on an error item of "-1" falls
         ' to Case Else, so the code range is left at the dialog's default.
-        Dim tankaCmb As ComboItemParts = xcmbTorihikiKbn.SelectedItem
+        Dim toriKbnItem As ComboItemParts = xcmbTorihikiKbn.SelectedItem
         If m_TEST Then outLog(System.Reflection.MethodBase.GetCurrentMethod.Name + "3")
 
         ' These ranges must match CheckKazeiRange: purchases 50 to 99, sales 10 to 39.
-        Select Case CInt(tankaCmb.Code)
+        Select Case CInt(toriKbnItem.Code)
             Case 1  '   仕入
                 dlg.m_sCodeFrom = 50
                 dlg.m_sCodeTo = 99
@@ -1195,7 +1191,6 @@ Public Class wndSyohizeiDialog
     '[戻値]
     ' --------------------------------------------------------------
     Private Sub CalcSotozeiSub(ByVal dKin As Decimal, ByVal sZeiritu As Short, ByRef pLong As Decimal)
-        Dim strZeiritu As String = String.Empty
         Dim dWork As Decimal = 0
 
         ' The rate is in tenths of a percent, so 100 means 10.0%. Example: dKin 1234 at rate 100
@@ -1231,7 +1226,6 @@ Public Class wndSyohizeiDialog
     ' --------------------------------------------------------------
     Private Sub CalcUtizeiSub(dKin As Decimal, sZeiritu As Short, ByRef pLong As Decimal)
 
-        Dim strZeiritu As String = String.Empty
         Dim dWork As Decimal = 0
         Dim dSingenzei As Decimal = 0
         Dim dWork2 As Decimal = 0

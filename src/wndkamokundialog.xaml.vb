@@ -243,7 +243,6 @@ Partial Public Class wndKamokuNDialog
             ' strKmkNmF 科目名
             Dim strKmkNmF As String = String.Empty
             ' strNaiNm 内部科目名
-            Dim strNaiNm As String = String.Empty
             Dim connection As DataConnection
             Dim dataTable As DataTable
             Dim sql As String = String.Empty

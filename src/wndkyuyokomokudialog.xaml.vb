@@ -225,7 +225,6 @@ Partial Public Class wndKyuyoKomokuDialog
     Private Sub SetDataSource()
         Try
             Dim strSQL As String = String.Empty
-            Dim strWhere As String = String.Empty
 
             Dim dtb As DataTable
 
