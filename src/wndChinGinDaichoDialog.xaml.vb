@@ -79,7 +79,7 @@ Partial Public Class wndChinGinDaichoDialog
         End Set
     End Property
 
-    Private Sub NaiyoEditDialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
             ' SetDataSource shows its own errors and does not rethrow them. After a failed query
             ' m_blnEnable stays False, so the dialog opens with Enter disabled and focus on

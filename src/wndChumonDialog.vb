@@ -93,7 +93,7 @@ Partial Public Class wndChumonDialog
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub NaiyoEditDialog_Loaded _
+    Private Sub Dialog_Loaded _
         (sender As Object, e As RoutedEventArgs) _
         Handles Me.Loaded
         Try

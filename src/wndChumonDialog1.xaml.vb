@@ -121,7 +121,7 @@ Partial Public Class wndChumonDialog1
     ''' <summary>
     ''' 明細読込で表示されるダイアログのLoadedイベント
     ''' </summary>
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
+    Private Sub Dialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         Try
             '処理区分によるボタン制御
             ElrezoFunc.IsCheckedEnumValue(docShori, GetType(ENM_SHORI_KBN), Me.m_Kbn)

@@ -77,7 +77,7 @@ Partial Public Class wndChumonDialog2
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As Object, _
+    Private Sub Dialog_Loaded(ByVal sender As Object, _
                                          ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         Try
 

@@ -75,7 +75,7 @@ Partial Public Class wndDataKbnDialog
         AddHandler Me.xbtnEnter.Click, AddressOf btnEnter_Click
     End Sub
 
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
+    Private Sub Dialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         Try
             Call SetDataSource()
 

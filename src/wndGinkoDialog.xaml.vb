@@ -112,7 +112,7 @@ Partial Public Class wndGinkoDialog
     ''' <summary>
     '''  窓が開くときに走る処理
     ''' </summary>
-    Private Sub NaiyoEditDialog_Loaded( _
+    Private Sub Dialog_Loaded( _
                                         ByVal sender As System.Object, _
                                         ByVal e As System.Windows.RoutedEventArgs _
                                       ) Handles Me.Loaded

@@ -106,7 +106,7 @@ Partial Public Class wndGyosyaDialog
         _iEd = 9999
     End Sub
 
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
+    Private Sub Dialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
 
         Try
             ' Data is loaded before focus is chosen, because m_blnEnable depends on the row

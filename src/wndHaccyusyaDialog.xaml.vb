@@ -50,7 +50,7 @@ Partial Public Class wndHaccyusyaDialog
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
             ' SetDataSource catches its own errors and leaves m_blnEnable False. A failed query
             ' therefore ends like an empty list: OK is disabled and focus goes to Cancel.

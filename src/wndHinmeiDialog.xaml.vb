@@ -184,7 +184,7 @@ Partial Public Class wndHinmeiDialog
     ''' then is the grid loaded, because SetDataSource reads all three. Any exception closes the
     ''' dialog with DialogResult False.
     ''' </summary>
-    Private Sub NaiyoEditDialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
             If IsFilteringKoshu Then
                 ' The getter is already False unless both IsKojiCd and IsKoshuCd are non-zero.

@@ -76,7 +76,7 @@ Partial Public Class wndJigyoDialog
 #End Region
 
 #Region " フォームイベント処理 "
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
 
             'データソース設定

@@ -57,7 +57,7 @@ Partial Public Class wndKaishaDialog
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub NaiyoEditDialog_Loaded _
+    Private Sub Dialog_Loaded _
    (sender As Object, e As RoutedEventArgs) _
    Handles Me.Loaded
         ' Any exception in this block shows the error and returns False to the caller.

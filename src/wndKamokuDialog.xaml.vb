@@ -150,7 +150,7 @@ Partial Public Class wndKamokuDialog
     '        e - イベントデフォルトパラメータｰ
     ' 戻り値:なし
     '-------------------------------------------------------------------------------
-    Private Sub NaiyoEditDialog_Loaded( _
+    Private Sub Dialog_Loaded( _
         ByVal sender As System.Object, _
         ByVal e As System.Windows.RoutedEventArgs) _
         Handles MyBase.Loaded

@@ -184,7 +184,7 @@ Partial Public Class wndKamokuKDialog
     '機能説明  :グリッドのデータソースを設定する。初期選択条件を設定する。
     '作成      :2010/07/22
     '****************************************************************************
-    Private Sub NaiyoEditDialog_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Try
             'グリッドにデータソースを設定。
             SetDataSource()

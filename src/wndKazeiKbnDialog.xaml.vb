@@ -84,7 +84,7 @@ Partial Public Class wndKazeiKbnDialog
 #Region "Formイベント"
 
     ' // ロード時。
-    Private Sub NaiyoEditDialog_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         If (m_TEST) Then outLog(System.Reflection.MethodBase.GetCurrentMethod.Name)
         Try
             Me.Title = "消費税課税区分"

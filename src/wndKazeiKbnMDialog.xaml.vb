@@ -85,7 +85,7 @@ Partial Public Class wndKazeiKbnMDialog
     ''' <history>
     ''' </history>
     ''' -----------------------------------------------------------------------------
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
             ' SetDataSource shows its own errors, so a failed query leaves m_blnEnable False and
             ' the dialog stays open with only Cancel usable.

@@ -159,7 +159,7 @@ Public Class wndKintaiDialog
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub NaiyoEditDialog_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles MyBase.Loaded
+    Private Sub Dialog_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles MyBase.Loaded
         Try
             SetDataSource()
 

@@ -69,7 +69,7 @@ Partial Public Class wndKojiDialog
         _EndNum = 99999999
     End Sub
 
-    Private Sub NaiyoEditDialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
             SetDataSource()
 

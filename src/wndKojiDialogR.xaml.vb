@@ -84,7 +84,7 @@ Partial Public Class wndKojiDialogR
 
     End Sub
 
-    Private Sub NaiyoEditDialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
+    Private Sub Dialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         Try
             ' Must run first: it fills the grid and sets m_blnEnable, which the selection and
             ' button state below depend on.

@@ -63,7 +63,7 @@ Partial Public Class wndKosyuDialog
     ''' <summary>
     ''' If loading fails, the dialog closes with DialogResult False.
     ''' </summary>
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
             SetDataSource()
             If m_blnEnable Then

@@ -81,7 +81,7 @@ Partial Public Class wndMiseiKojiUtwkDialog
     ''' <summary>
     ''' SetDataSource must run first, because setGridSelection scans the records it loads.
     ''' </summary>
-    Private Sub NaiyoEditDialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
 
         Try
             ' データグリッドデータセット

@@ -58,7 +58,7 @@ Partial Public Class wndNendoDialog
         _EndNum = 9999
         CompCd = p_CompCd
     End Sub
-    Private Sub NaiyoEditDialog_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         '内容：画面ロード処理
         Try
             ' SetDataSource catches its own errors, so a database failure leaves the dialog open

@@ -95,7 +95,7 @@ Public Class wndSeikyuDialog
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub NaiyoEditDialog_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
 
         Try
             CKRBASELIBRARY.CkrFunc.IsCheckedEnumValue(Me.docShori, GetType(ENM_SHORI_KBN), m_Kbn)

@@ -143,7 +143,7 @@ Public Class wndShoZokKaDialog
     ''' <param name="sender">イベント発生オブジェクト</param>
     ''' <param name="e">イベントデータ</param>
     ''' <remarks></remarks>
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
         ' Data is loaded first because m_blnEnable and the grid records used for preselection both
         ' come from SetDataSource.
         Try '--/ 例外処理開始 /--'

@@ -100,7 +100,7 @@ Partial Public Class wndSitenDialog
 
 #Region "イベント"
 
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
         Try
             Me.SetDataSource()
 

@@ -208,7 +208,7 @@ Partial Public Class wndSyainDialog : Inherits ComDialog
     '<summary>
     '初期処理
     '</summary>
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
             ' SetDataSource must run first because it sets m_blnEnable; if the query fails, the
             ' error is shown inside it and m_blnEnable stays False, so the dialog opens with the

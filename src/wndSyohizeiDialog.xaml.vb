@@ -202,7 +202,7 @@ Public Class wndSyohizeiDialog
 #End Region
 
 #Region "フォームロードイベント"
-    Private Sub NaiyoEditDialog_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Try
             ' キャプションタイトル
             SetCaptionTitle()

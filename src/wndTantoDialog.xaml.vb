@@ -66,7 +66,7 @@ Partial Public Class wndTantoDialog
     ''' <summary>
     ''' Loadイベント
     ''' </summary>
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) _
+    Private Sub Dialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) _
          Handles MyBase.Loaded
         Try
             'グリッドデータセット

@@ -125,7 +125,7 @@ Partial Public Class wndTekiyoDialog
 
     Private m_blnEnable As Boolean
 
-    Private Sub NaiyoEditDialog_Loaded(sender As Object, e As RoutedEventArgs) Handles MyBase.Loaded
+    Private Sub Dialog_Loaded(sender As Object, e As RoutedEventArgs) Handles MyBase.Loaded
         Try
             SetDataSource()
             If m_blnEnable Then

@@ -40,7 +40,7 @@ Partial Public Class wndUnitDialog
     ''' <history>
     ''' 2020/09/03  新規作成
     ''' </history>
-    Private Sub NaiyoEditDialog_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles Me.Loaded
         Try
             'データソース設定
             Call SetDataSource()

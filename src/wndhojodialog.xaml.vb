@@ -103,7 +103,7 @@ Partial Public Class wndHojoDialog
     ''' </summary>
     ''' <param name="sender">オブジェクト</param>
     ''' <param name="e">引数データ</param>
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
             ' ダイアログに内容をセット
             SetDataSource()

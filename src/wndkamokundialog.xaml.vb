@@ -132,7 +132,7 @@ Partial Public Class wndKamokuNDialog
         AddHandler xbtnEnter.Click, AddressOf btnEnter_Click
     End Sub
 
-    Private Sub NaiyoEditDialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
             'データソース設定処理
             SetDataSource()

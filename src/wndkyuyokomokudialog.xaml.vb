@@ -99,7 +99,7 @@ Partial Public Class wndKyuyoKomokuDialog
     ''' <summary>
     ''' フォームロードイベント
     ''' </summary>
-    Private Sub NaiyoEditDialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Dialog_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
 
             '項目リストセット
