@@ -313,17 +313,17 @@ Public Class wndSyohizeiDialog
 
             If strType.IndexOf("XamComboEditor") >= 0 Then
                 Dim cmb As Infragistics.Controls.Editors.XamComboEditor = sender
-                strName = cmb.Name.ToString
+                strName = cmb.Name
             ElseIf strType.IndexOf("XamNumericEditor") >= 0 Then
                 Dim txt As Infragistics.Windows.Editors.XamNumericEditor = sender
-                strName = txt.Name.ToString
+                strName = txt.Name
 
                 If strName.Equals("xtxtKazeiKbnCode") Then
                     txt.SelectAll()
                 End If
             ElseIf strType.IndexOf("XamTextEditor") >= 0 Then
                 Dim txt As Infragistics.Windows.Editors.XamTextEditor = sender
-                strName = txt.Name.ToString
+                strName = txt.Name
 
                 If strName.Equals("xtxtSotoZei") Or strName.Equals("xtxtUchiZei") Then
                     txt.SelectAll()
@@ -351,13 +351,13 @@ Public Class wndSyohizeiDialog
             Dim strName As String = String.Empty
             If strType.IndexOf("XamComboEditor") >= 0 Then
                 Dim cmb As Infragistics.Controls.Editors.XamComboEditor = sender
-                strName = cmb.Name.ToString
+                strName = cmb.Name
             ElseIf strType.IndexOf("XamNumericEditor") >= 0 Then
                 Dim txt As Infragistics.Windows.Editors.XamNumericEditor = sender
-                strName = txt.Name.ToString
+                strName = txt.Name
             ElseIf strType.IndexOf("XamTextEditor") >= 0 Then
                 Dim txt As Infragistics.Windows.Editors.XamTextEditor = sender
-                strName = txt.Name.ToString
+                strName = txt.Name
             End If
 
             ' Up and Down step one item and stop at either end. A change of rate marks both taxes
@@ -833,8 +833,8 @@ Public Class wndSyohizeiDialog
         dlg.ShowDialog()
 
 
-        If dlg.CodeValue.ToString.Length > 0 Then
-            xtxtKazeiKbnCode.Text = dlg.CodeValue.ToString
+        If dlg.CodeValue.Length > 0 Then
+            xtxtKazeiKbnCode.Text = dlg.CodeValue
             ' Setting the text above fires TextChanged first, which validates and writes
             ' cKazeiKbn. That is why this line reads the code from m_pstGetShozei after the
             ' assignment.
