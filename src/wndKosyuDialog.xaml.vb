@@ -131,9 +131,9 @@ Partial Public Class wndKosyuDialog
                 .AppendLine("SELECT COUNT(工種コード) AS 件数 FROM KF23")
                 .AppendFormat("WHERE 工事コード={0} AND 工種コード={1} AND 品名コード='     '", _KojiCode, win.lKoshuCd)
             End With
-            Dim intCKC As Integer = CnvCInt(m_clsConDB.ExecuteScaler(sbSql.ToString), 0)
+            Dim intCount As Integer = CnvCInt(m_clsConDB.ExecuteScaler(sbSql.ToString), 0)
             ' A category already recorded for this project is not added twice.
-            If 0 < intCKC Then
+            If 0 < intCount Then
                 CkrMessage.ShowInfomation("選択された工種名コードはすでに登録されています。")
                 Exit Sub
             End If
